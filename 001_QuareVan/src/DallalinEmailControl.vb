@@ -555,4 +555,17 @@ LoadCompleted:
     End Sub
 
 
+    ''' <summary>
+    ''' The files of the attachment folder (Dallalin_AttachmentFolder) whose names hold the employee's code
+    ''' or PAN as a whole word, each with a leading comma, so that the caller can append them to its list.
+    ''' </summary>
+    Public Function Get_Dynamic_Files(ByVal EmpCode As String, ByVal PAN As String) As String
+        Dim sFiles As String = ""
+        If gAttachmentFilePath = "" OrElse Not Directory.Exists(gAttachmentFilePath) Then Return ""
+        For Each sFile As String In Directory.GetFiles(gAttachmentFilePath)
+            Dim sWords() As String = Regex.Split(Path.GetFileNameWithoutExtension(sFile), "[^A-Za-z0-9]+")
+            If (Trim(EmpCode) <> "" AndAlso sWords.Contains(Trim(EmpCode))) OrElse (Trim(PAN) <> "" AndAlso sWords.Contains(Trim(PAN))) Then sFiles &= "," & sFile
+        Next
+        Return sFiles
+    End Function
 End Class

@@ -416,7 +416,7 @@ Module ModuleMain
             ' and Base64 "QUJe".
             NewData = kEncoding.GetBytes(InputStr)
             ' RID takes the TAN with surrounding spaces trimmed.
-            sMTRData = "?RID=" & Trim(gTAN) & "&Input=" & Convert.ToBase64String(NewData)
+            sMTRData = "?RID=" & Trim(gTAN) & "&Input=" & System.Convert.ToBase64String(NewData)
 
             sMTRLink = "http://www.efile.example/Default.aspx" & sMTRData
 

@@ -122,7 +122,7 @@ Partial Public Class Dallalin_Form16
                 r.Item("Cert80GBody") = Me.txt80GBody.Text
                 r.Item("Cert80GSubject") = Me.txt80GSubject.Text
                 r.Item("IsShareData") = Me.CheckBoxSharedata.Checked
-                r.Item("IsShowSYDETROBrand") = Me.CheckBoxAllowSYDETROBranding.Checked
+                r.Item("IsShowSYDETROBrand") = Me.CheckBoxAllowMITRBranding.Checked
             Next
             tbl.AcceptChanges()
 
@@ -223,7 +223,7 @@ Partial Public Class Dallalin_Form16
             Me.CheckBoxAddPassword.Checked = CBool(dt.Rows(0)("IsAddPwd"))
             Me.chk80Cert.Checked = CBool(dt.Rows(0)("Is80Cert"))
             Me.CheckBoxSharedata.Checked = CBool(dt.Rows(0)("IsShareData"))
-            Me.CheckBoxAllowSYDETROBranding.Checked = CBool(dt.Rows(0)("IsShowSYDETROBrand"))
+            Me.CheckBoxAllowMITRBranding.Checked = CBool(dt.Rows(0)("IsShowSYDETROBrand"))
             Me.txt80GBody.Text = dt.Rows(0)("Cert80GBody").ToString
             Me.txt80GSubject.Text = dt.Rows(0)("Cert80GSubject").ToString
 
@@ -236,25 +236,25 @@ Partial Public Class Dallalin_Form16
         Get_PIN_Details()
 
         Me.CheckBoxSharedata.Checked = True
-        Me.CheckBoxAllowSYDETROBranding.Checked = True
+        Me.CheckBoxAllowMITRBranding.Checked = True
         Me.txtFooterName.Enabled = False
         Dim k As Integer = gRegKeyVal
 
         Select Case k
             Case 25000
                 Me.CheckBoxSharedata.Visible = True
-                Me.CheckBoxAllowSYDETROBranding.Visible = True
+                Me.CheckBoxAllowMITRBranding.Visible = True
                 Me.txtFooterName.Text = "sample-tax-portal.example"
                 Me.txtFooterName.Enabled = True
             Case 5000
                 Me.CheckBoxSharedata.Visible = True
                 Me.txtFooterName.Enabled = True
-                Me.CheckBoxAllowSYDETROBranding.Visible = False
+                Me.CheckBoxAllowMITRBranding.Visible = False
             Case 2000
                 Me.txtFooterName.Text = "sample-tax-portal.example"
                 Me.txtFooterName.Enabled = False
                 Me.CheckBoxSharedata.Visible = False
-                Me.CheckBoxAllowSYDETROBranding.Visible = False
+                Me.CheckBoxAllowMITRBranding.Visible = False
         End Select
     End Sub
     Public Sub RefreshSystemCertificateList()
@@ -494,6 +494,57 @@ Partial Public Class Dallalin_Form16
             PwdHandler.Permissions.FillInForms = False
         Catch ex As Exception
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Cuts the batch PDF of a turbo run into one file per employee, in the order of arrOrgFiles. Each
+    ''' employee has RecCounter pages (one fewer when bExtraF16, whose count holds a page that the
+    ''' report does not print), plus the 80G certificate page when his Section 80G amount is not zero.
+    ''' </summary>
+    Private Sub Main_Split(ByVal sTempPdfPath As String, ByVal arrOrgFiles() As String, ByVal RecCounter As Integer, ByVal sSection80G_GrossAmount1() As String, ByVal rowCount As Integer, ByVal arrPans() As String, ByVal bExtraF16 As Boolean)
+        Dim iPage As Integer = 0
+        Using source = PdfSharp.Pdf.IO.PdfReader.Open(sTempPdfPath, PdfSharp.Pdf.IO.PdfDocumentOpenMode.Import)
+            For iFile As Integer = 0 To rowCount - 1
+                Dim iPages As Integer = RecCounter - IIf(bExtraF16, 1, 0) + IIf(Val(sSection80G_GrossAmount1(iFile)) <> 0, 1, 0)
+                Using target As New PdfSharp.Pdf.PdfDocument
+                    For j As Integer = 1 To iPages
+                        If iPage >= source.PageCount Then Throw New Exception("The batch PDF has too few pages for employee " & arrPans(iFile) & ".")
+                        target.AddPage(source.Pages(iPage))
+                        iPage += 1
+                    Next
+                    target.Save(arrOrgFiles(iFile))
+                End Using
+            Next
+        End Using
+    End Sub
+
+    ''' <summary>Turns the http links in the PDF (the e-filing link among them) into https.</summary>
+    Private Sub ChangeToHttps(ByVal Ifile As String)
+        If Not File.Exists(Ifile) Then Exit Sub
+        Dim bChanged As Boolean = False
+        Using doc = PdfSharp.Pdf.IO.PdfReader.Open(Ifile, PdfSharp.Pdf.IO.PdfDocumentOpenMode.Modify)
+            For Each page As PdfSharp.Pdf.PdfPage In doc.Pages
+                For Each annot As PdfSharp.Pdf.Annotations.PdfAnnotation In page.Annotations
+                    Dim action = annot.Elements.GetDictionary("/A")
+                    If action IsNot Nothing AndAlso action.Elements.GetString("/URI").StartsWith("http://", StringComparison.OrdinalIgnoreCase) Then
+                        action.Elements.SetString("/URI", "https://" & action.Elements.GetString("/URI").Substring(7))
+                        bChanged = True
+                    End If
+                Next
+            Next
+            If bChanged Then doc.Save(Ifile)
+        End Using
+    End Sub
+
+    ''' <summary>Attaches the employee's own file (PDFAttach with his code for &lt;EmpNo&gt;) to his PDF.</summary>
+    Private Sub AttachPDF(ByVal sEmpCode As String, ByVal Ifile As String)
+        If PDFAttach = "" OrElse Not File.Exists(Ifile) Then Exit Sub
+        Dim sAttach As String = Replace(PDFAttach, "<EmpNo>", Trim(sEmpCode))
+        If Not File.Exists(sAttach) Then Exit Sub
+        Using doc = PdfSharp.Pdf.IO.PdfReader.Open(Ifile, PdfSharp.Pdf.IO.PdfDocumentOpenMode.Modify)
+            doc.AddEmbeddedFile(Path.GetFileName(sAttach), sAttach)
+            doc.Save(Ifile)
+        End Using
     End Sub
 
 End Class

@@ -98,6 +98,10 @@ Module ModuleMain
     Public gIsShowBranding As Boolean = True
     Public gIsShareData As Boolean = True
     Public gDS_Data As DataSet = Nothing 'TURBO
+    ' Read by the e-mail control, which this part compiles from QuareVan's source.
+    Public gIsRecordWise As Boolean = False
+    Public gDeducteeDetails As DataTable
+    Public gOptionsXMLPath As String = My.Application.Info.DirectoryPath & "\Options.xml"
 
     Public bEmp1 As Boolean = False
     Public bEmp2 As Boolean = False
