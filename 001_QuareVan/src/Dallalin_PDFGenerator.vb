@@ -118,7 +118,7 @@ Public Class Dallalin_PDFGenerator
     End Sub
     Public Sub CreateOptionsXML()
         Try
-            File.WriteAllText(gOptionsXMLPath, "<?xml version=""1.0"" standalone=""yes""?><dataroot generated=""2009-08-25T16:49:20""><Options> <SignedPDFPath>C:\Dallalin\Form16A\Signed</SignedPDFPath><ShowLogo>True</ShowLogo><ShowScannedSign>True</ShowScannedSign><MarkDuplicate>False</MarkDuplicate><PageFooterName>DALLALIN</PageFooterName><PdfName>System</PdfName><IsSign>True</IsSign><IsAddPassword>False</IsAddPassword><ShowSignAllPages>False</ShowSignAllPages><PrintDSC>False</PrintDSC><LastSNo>0</LastSNo></Options></dataroot>")
+            File.WriteAllText(gOptionsXMLPath, "<?xml version=""1.0"" standalone=""yes""?><dataroot generated=""2009-08-25T16:49:20""><Options> <SignedPDFPath>C:\Dallalin\Form16A\Signed</SignedPDFPath><ShowLogo>True</ShowLogo><ShowScannedSign>True</ShowScannedSign><MarkDuplicate>False</MarkDuplicate><PageFooterName>DALLALIN</PageFooterName><PdfName>System</PdfName><IsSign>True</IsSign><IsAddPassword>False</IsAddPassword><IsRecordwise>False</IsRecordwise><ShowSignAllPages>False</ShowSignAllPages><PrintDSC>False</PrintDSC><LastSNo>0</LastSNo></Options></dataroot>")
         Catch ex As Exception
             MsgBox("Unable to create Options file control cannot be load.", MsgBoxStyle.Critical)
         End Try
@@ -1014,7 +1014,7 @@ Skip:
             gIsMarkDuplicate = chkDuplicate.Checked
             gFooterName = txtFooterName.Text
             gPDFName = cmbPdfname.Text
-            ' The default file has 11 columns and UpdateOptions writes 12, so both pass this test;
+            ' The default file and UpdateOptions both write 12 columns, so both pass this test;
             ' otherwise gLastSNo is set to Nothing.
             If dTab.Columns.Count > 10 Then gLastSNo = CDec(dTab.Rows(0).Item("LastSNo")) Else gLastSNo = Nothing
 

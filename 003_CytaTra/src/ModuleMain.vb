@@ -67,7 +67,7 @@ Module ModuleMain
     Public gIs12BAHeadsChanged As Boolean = False
 
     Public gSaveReportLocation As String = My.Application.Info.DirectoryPath & "\data\ITReport.xls"
-    Public gOptionsPath As String = My.Application.Info.DirectoryPath & "\Data\Format\Options.xml"
+    Public gOptionsPath As String = My.Application.Info.DirectoryPath & "\data\format\Options.xml"
     Public gWhichCheck As String = ""
     Public gWchDedDetails As String = ""
     Public gPreEmplrIncome As String = ""
@@ -75,9 +75,9 @@ Module ModuleMain
     Public gEvtWriteAccess As Boolean = False
     Public gFileDataPath As String = ""
     Public gSEFPassword As String = "LorrenexProd1"
-    Public gAlter_Heads_Path As String = My.Application.Info.DirectoryPath & "\Data\Format\Alter_Headings.xml"
+    Public gAlter_Heads_Path As String = My.Application.Info.DirectoryPath & "\data\format\Alter_Headings.xml"
 
-    Public gOptionsFilePath As String = My.Application.Info.DirectoryPath & "\Data\Format\EmailOptions.xml"
+    Public gOptionsFilePath As String = My.Application.Info.DirectoryPath & "\data\format\EmailOptions.xml"
     Public gIsbodyHtml As Boolean = False
     Public gIsFromOutLook As Boolean = False
     Public gIsFromSmtp As Boolean = False
@@ -88,7 +88,7 @@ Module ModuleMain
     Public gAllowSigning As Boolean = False
     Public gAllowMailing As Boolean = False
     ''' <summary>
-    ''' Names the same file as gAlter_Heads_Path, since Windows paths ignore case.
+    ''' Names the same file as gAlter_Heads_Path.
     ''' </summary>
     Public gAlterHeadingsXMLPath As String = sTemplatePath & "Alter_Headings.xml"
     ''' <summary>
@@ -997,7 +997,9 @@ SendToir:
                                     "          <xs:element name=""_x0038_0GBody"" type=""xs:string"" minOccurs=""0"" msdata:Ordinal=""39"" />" & _
                                     "          <xs:element name=""_x0038_0GSubject"" type=""xs:string"" minOccurs=""0"" msdata:Ordinal=""40"" />" & _
                                     "          <xs:element name=""Cert80GBody"" type=""xs:string"" minOccurs=""0"" msdata:Ordinal=""41"" />" & _
-                                    "          <xs:element name=""Cert80GSubject"" type=""xs:string"" minOccurs=""0"" msdata:Ordinal=""42"" />"
+                                    "          <xs:element name=""Cert80GSubject"" type=""xs:string"" minOccurs=""0"" msdata:Ordinal=""42"" />" & _
+                                    "          <xs:element name=""IsShareData"" type=""xs:boolean"" msdata:Ordinal=""43"" />" & _
+                                    "          <xs:element name=""IsShowSYDETROBrand"" type=""xs:boolean"" msdata:Ordinal=""44"" />"
 
                 ' The default paths embed Left(AYear, 4) and DeductorName as they are at the
                 ' moment this runs. For example, AYear 2010-11 gives a 2010 folder.
@@ -1046,6 +1048,8 @@ SendToir:
             "    <Is80Cert>true</Is80Cert>" & _
             "    <Cert80GBody>which is a voluntary contribution made by him/her and accordingly deducted from his/her salaryin financial year 2008-09 and paid in consolidation with our other employees contribution to said FUND vide one single Cheque No.944463 dt.04.12.2008 for Rs.6, 50,850/- drawn on HDFC Bank Limited, Mumbai.</Cert80GBody>" & _
             "    <Cert80GSubject>""Chief Minister Relief Fund-Bihar""</Cert80GSubject>" & _
+            "    <IsShareData>true</IsShareData>" & _
+            "    <IsShowSYDETROBrand>true</IsShowSYDETROBrand>" & _
             "  </Options>" & _
             "</NewDataSet>"
 
