@@ -34,6 +34,8 @@ Public Class MainWindow
         Form16A.Dallalin_DeductorName = "Sample Traders"
         Form16A.Dallalin_Data = deductees.Tables("Deductee")
         Form16A.Dallalin_Is_Software_Registered = isRegistered
+        Form16A.Dallalin_PeriodFromDate = New Date(2009, 4, 1)
+        Form16A.Dallalin_PeriodToDate = New Date(2010, 3, 31)
         Form16A.Dallalin_Quarters_Ack_Nos = {"QA0001", "QA0002", "QA0003", "QA0004"}
 
         Form16AMail.Dallalin_Details = deductees.Tables("Deductee")

@@ -1,0 +1,53 @@
+Imports System.IO
+
+<TestFixture, Apartment(Threading.ApartmentState.STA)>
+Public Class Form16Tests
+    ''' <summary>Takes the wizard, as a user would, to the summary (stage 10) with signing off, and prepares stage 11.</summary>
+    Private Shared Function ToSummary(ByVal window As Start.MainWindow, ByVal turbo As Boolean) As String
+        Dim wizard = window.Form16
+        Dim folder = NewFolder()
+        wizard.CheckDSC.Checked = False
+        wizard.ButtonNext.PerformClick()
+        wizard.tbSourceFolder.Text = folder
+        wizard.tbDestFolder.Text = folder
+        For i = 1 To 5
+            wizard.ButtonNext.PerformClick()
+        Next
+        wizard.chkTurbo.Checked = turbo
+        wizard.ProcessGrid()
+        Return folder
+    End Function
+
+    <Test>
+    Public Sub NormalRunWritesEachEmployeesForm16WithTheAmountInWords()
+        Using window = OpenMainWindow(), answers As New MessageBoxAnswerer
+            Dim folder = ToSummary(window, False)
+            RunDoWork(window.Form16)
+            Dim files = Directory.GetFiles(folder, "*.pdf").Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f).ToArray()
+            Assert.That(files, [Is].EqualTo({"E1[AAAPM1111A].pdf", "E2[BBBPD2222B].pdf", "E3[CCCPJ3333C].pdf"}))
+            Dim text = PdfText(Path.Combine(folder, files(2)))
+            StringAssert.Contains("{F16.Employee_Serial_Number}='E3'", text)
+            StringAssert.Contains("Rs. 2345678 (RUPEES TWENTY THREE LAKH FORTY FIVE THOUSAND SIX HUNDRED SEVENTY EIGHT ONLY)", text.Replace(vbLf, " "))
+            StringAssert.Contains("Unregistered Version", text)
+            Assert.That(window.Form16.Dallalin_Output.Rows.Count, [Is].EqualTo(3))
+        End Using
+    End Sub
+
+    <Test>
+    Public Sub TurboRunSplitsTheBatchIntoEachEmployeesPages()
+        Using window = OpenMainWindow(), answers As New MessageBoxAnswerer
+            Dim folder = ToSummary(window, True)
+            RunDoWork(window.Form16)
+            Dim files = Directory.GetFiles(folder, "*.pdf").Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f).ToArray()
+            Assert.That(files, [Is].EqualTo({"E1[AAAPM1111A].pdf", "E2[BBBPD2222B].pdf", "E3[CCCPJ3333C].pdf"}))
+            Dim first = PdfText(Path.Combine(folder, files(0)))
+            Dim second = PdfText(Path.Combine(folder, files(1)))
+            Assert.That(first.Split(ChrW(12)).Length - 1, [Is].EqualTo(6), "five pages and the 80G page")
+            StringAssert.Contains("Employee_Serial_Number: E1", first)
+            StringAssert.Contains("section 80G", first)
+            Assert.That(second.Split(ChrW(12)).Length - 1, [Is].EqualTo(5))
+            StringAssert.Contains("Employee_Serial_Number: E2", second)
+            StringAssert.DoesNotContain("E1", second)
+        End Using
+    End Sub
+End Class
