@@ -6,8 +6,9 @@ Public Module Ui
     Public ReadOnly HostFolder As String = Path.Combine(TestContext.CurrentContext.TestDirectory, "host")
 
     ''' <summary>Creates and shows the main window as the start does, so that every control has loaded.</summary>
-    Public Function OpenMainWindow() As Start.MainWindow
+    Public Function OpenMainWindow(Optional ByVal beforeShow As Action(Of Start.MainWindow) = Nothing) As Start.MainWindow
         Dim window As New Start.MainWindow(HostFolder)
+        If beforeShow IsNot Nothing Then beforeShow(window)
         window.Show()
         Application.DoEvents()
         Return window

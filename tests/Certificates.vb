@@ -1,0 +1,65 @@
+Imports System.IO
+Imports Org.BouncyCastle.Crypto
+Imports Org.BouncyCastle.Crypto.Generators
+Imports Org.BouncyCastle.Crypto.Operators
+Imports Org.BouncyCastle.Math
+Imports Org.BouncyCastle.Pkcs
+Imports Org.BouncyCastle.Security
+Imports Org.BouncyCastle.X509
+
+''' <summary>Self-signed RSA test certificates made by the tests themselves.</summary>
+Public Module Certificates
+    ''' <summary>Writes a PFX file (with password) holding a new certificate for commonName and its key.</summary>
+    Public Function MakePfx(ByVal commonName As String, ByVal password As String) As String
+        Dim keys = NewKeys()
+        Dim cert = NewCertificate(commonName, keys)
+        Dim store = New Pkcs12StoreBuilder().Build()
+        store.SetKeyEntry("signer", New AsymmetricKeyEntry(keys.Private), {New X509CertificateEntry(cert)})
+        Dim file = Path.Combine(NewFolder(), commonName & ".pfx")
+        Using s = System.IO.File.Create(file)
+            store.Save(s, password.ToCharArray(), New SecureRandom())
+        End Using
+        Return file
+    End Function
+
+    ''' <summary>Writes a PEM file with a new certificate for commonName and its unencrypted RSA key.</summary>
+    Public Function MakePem(ByVal commonName As String) As String
+        Dim keys = NewKeys()
+        Dim cert = NewCertificate(commonName, keys)
+        Dim file = Path.Combine(NewFolder(), commonName & ".pem")
+        Using w As New StreamWriter(file)
+            Dim pem As New Org.BouncyCastle.OpenSsl.PemWriter(w)
+            pem.WriteObject(cert)
+            pem.WriteObject(keys.Private)
+        End Using
+        Return file
+    End Function
+
+    Private Function NewKeys() As AsymmetricCipherKeyPair
+        Dim gen As New RsaKeyPairGenerator()
+        gen.Init(New KeyGenerationParameters(New SecureRandom(), 2048))
+        Return gen.GenerateKeyPair()
+    End Function
+
+    Private Function NewCertificate(ByVal commonName As String, ByVal keys As AsymmetricCipherKeyPair) As Org.BouncyCastle.X509.X509Certificate
+        Dim gen As New X509V3CertificateGenerator()
+        Dim name As New Org.BouncyCastle.Asn1.X509.X509Name("CN=" & commonName)
+        gen.SetSerialNumber(BigInteger.ValueOf(DateTime.Now.Ticks))
+        gen.SetIssuerDN(name)
+        gen.SetSubjectDN(name)
+        gen.SetNotBefore(DateTime.UtcNow.AddDays(-1))
+        gen.SetNotAfter(DateTime.UtcNow.AddYears(1))
+        gen.SetPublicKey(keys.Public)
+        Return gen.Generate(New Asn1SignatureFactory("SHA256WITHRSA", keys.Private))
+    End Function
+
+    ''' <summary>What poppler's pdfsig reports on a PDF's signatures.</summary>
+    Public Function PdfSig(ByVal file As String, ByVal password As String) As String
+        Dim info As New ProcessStartInfo("pdfsig", "-upw " & password & " """ & file & """") With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
+        Using p = Process.Start(info)
+            Dim text = p.StandardOutput.ReadToEnd() & p.StandardError.ReadToEnd()
+            p.WaitForExit()
+            Return text
+        End Using
+    End Function
+End Module
