@@ -80,7 +80,7 @@ Namespace SBX509
                 p.D = Pad(p.D, n) : p.P = Pad(p.P, n \ 2) : p.Q = Pad(p.Q, n \ 2) : p.DP = Pad(p.DP, n \ 2) : p.DQ = Pad(p.DQ, n \ 2) : p.InverseQ = Pad(p.InverseQ, n \ 2)
                 Dim key As New RSACryptoServiceProvider
                 key.ImportParameters(p)
-                Certificate.PrivateKey = key
+                Certificate = Certificate.CopyWithPrivateKey(key)
             End If
         End Sub
 

@@ -53,6 +53,38 @@ Public Module Certificates
         Return gen.Generate(New Asn1SignatureFactory("SHA256WITHRSA", keys.Private))
     End Function
 
+    ''' <summary>A new certificate with its private key in the current user's "MY" store while in use.</summary>
+    Public Class StoreCertificate
+        Implements IDisposable
+        Private ReadOnly _cert As Security.Cryptography.X509Certificates.X509Certificate2
+        Private ReadOnly _key As Security.Cryptography.RSACryptoServiceProvider
+
+        Public Sub New(ByVal commonName As String)
+            _cert = New Security.Cryptography.X509Certificates.X509Certificate2(MakePfx(commonName, "pw"), "pw", Security.Cryptography.X509Certificates.X509KeyStorageFlags.Exportable)
+            ' Mono's store keeps only the certificate (certs/MY/tbp-HASH.cer); reading it back, Mono takes
+            ' the private key from the key container named HASH: the upper-case hex digest, by the
+            ' signature's hash algorithm, of the certificate's to-be-signed part. The key is put there first.
+            Dim tbs = New X509CertificateParser().ReadCertificate(_cert.RawData).GetTbsCertificate()
+            Dim hash = BitConverter.ToString(Security.Cryptography.SHA256.Create().ComputeHash(tbs)).Replace("-", "")
+            _key = New Security.Cryptography.RSACryptoServiceProvider(New Security.Cryptography.CspParameters With {.KeyContainerName = hash})
+            _key.ImportParameters(CType(_cert.PrivateKey, Security.Cryptography.RSA).ExportParameters(True))
+            _key.PersistKeyInCsp = True
+            Using store As New Security.Cryptography.X509Certificates.X509Store("MY", Security.Cryptography.X509Certificates.StoreLocation.CurrentUser)
+                store.Open(Security.Cryptography.X509Certificates.OpenFlags.ReadWrite)
+                store.Add(_cert)
+            End Using
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Using store As New Security.Cryptography.X509Certificates.X509Store("MY", Security.Cryptography.X509Certificates.StoreLocation.CurrentUser)
+                store.Open(Security.Cryptography.X509Certificates.OpenFlags.ReadWrite)
+                store.Remove(_cert)
+            End Using
+            _key.PersistKeyInCsp = False
+            _key.Clear()
+        End Sub
+    End Class
+
     ''' <summary>What poppler's pdfsig reports on a PDF's signatures.</summary>
     Public Function PdfSig(ByVal file As String, ByVal password As String) As String
         Dim info As New ProcessStartInfo("pdfsig", "-upw " & password & " """ & file & """") With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}

@@ -41,29 +41,48 @@ Public Class SigningTests
     End Sub
 
     <Test>
+    Public Sub Form16AIsSignedWithAPemCertificate()
+        Dim folder = SignedRun(MakePem("Test Signer PEM"), "")
+        StringAssert.Contains("Signer Certificate Common Name: Test Signer PEM", PdfSig(Path.Combine(folder, "194H - Commission", "5_[CCCPI9012C]_103.pdf"), "CCCPI9012C"))
+    End Sub
+
+    <Test>
     Public Sub Form16AIsSignedWithACertificateOfTheUsersStore()
-        Dim cert As New Security.Cryptography.X509Certificates.X509Certificate2(MakePfx("Test Signer Store", "pw"), "pw", Security.Cryptography.X509Certificates.X509KeyStorageFlags.Exportable Or Security.Cryptography.X509Certificates.X509KeyStorageFlags.PersistKeySet)
-        Dim store As New Security.Cryptography.X509Certificates.X509Store("MY", Security.Cryptography.X509Certificates.StoreLocation.CurrentUser)
-        ' Mono's store keeps only the certificate (certs/MY/tbp-HASH.cer); reading it back, Mono takes
-        ' the private key from the key container named HASH: the upper-case hex digest, by the
-        ' signature's hash algorithm, of the certificate's to-be-signed part. The key is put there first.
-        Dim tbs = New Org.BouncyCastle.X509.X509CertificateParser().ReadCertificate(cert.RawData).GetTbsCertificate()
-        Dim hash = BitConverter.ToString(Security.Cryptography.SHA256.Create().ComputeHash(tbs)).Replace("-", "")
-        Dim key As New Security.Cryptography.RSACryptoServiceProvider(New Security.Cryptography.CspParameters With {.KeyContainerName = hash})
-        key.ImportParameters(CType(cert.PrivateKey, Security.Cryptography.RSA).ExportParameters(True))
-        key.PersistKeyInCsp = True
-        store.Open(Security.Cryptography.X509Certificates.OpenFlags.ReadWrite)
-        store.Add(cert)
-        Try
+        Using signer As New StoreCertificate("Test Signer Store")
             Dim folder = SignedRun("", "", "Test Signer Store")
             Dim sig = PdfSig(Path.Combine(folder, "194J - Professional fees", "3_[BBBPS5678B]_102.pdf"), "BBBPS5678B")
             StringAssert.Contains("Signer Certificate Common Name: Test Signer Store", sig)
             StringAssert.Contains("Signature is Valid", sig)
-        Finally
-            store.Remove(cert)
-            store.Close()
-            key.PersistKeyInCsp = False
-            key.Clear()
-        End Try
+        End Using
+    End Sub
+
+    <Test>
+    Public Sub Form16IsSignedAndOpensOnlyWithTheChosenColumn()
+        Using signer As New StoreCertificate("Form16 Signer"), answers As New MessageBoxAnswerer
+            Using window = OpenMainWindow()
+                Dim wizard = window.Form16
+                Dim folder = NewFolder()
+                wizard.CheckDSC.Checked = True
+                wizard.ButtonNext.PerformClick()
+                Dim row = wizard.DGCertList.Rows.Cast(Of DataGridViewRow)().First(Function(r) CStr(r.Cells(0).Value) = "Form16 Signer")
+                wizard.DGCertList.CurrentCell = row.Cells(0)
+                wizard.ButtonNext.PerformClick()
+                wizard.CheckBoxAddPassword.Checked = True
+                wizard.cmbPwd.Text = "Date of Birth"
+                wizard.ButtonNext.PerformClick()
+                wizard.tbSourceFolder.Text = Path.Combine(folder, "unsigned")
+                wizard.tbDestFolder.Text = Path.Combine(folder, "signed")
+                Do While wizard.ButtonNext.Text <> "Finish"
+                    wizard.ButtonNext.PerformClick()
+                Loop
+                wizard.chkTurbo.Checked = False
+                wizard.ProcessGrid()
+                RunDoWork(wizard)
+                Dim file = Path.Combine(folder, "signed", "E2[BBBPD2222B].pdf")
+                StringAssert.Contains("Signer Certificate Common Name: Form16 Signer", PdfSig(file, "02021985"))
+                Assert.Throws(Of IOException)(Sub() PdfText(file, "BBBPD2222B"))
+                StringAssert.Contains("Unregistered Version | Digitally Signed", PdfText(file, "02021985"))
+            End Using
+        End Using
     End Sub
 End Class
