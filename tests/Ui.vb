@@ -46,8 +46,9 @@ Public Module Ui
 
         Private Sub AnswerOpenBoxes(ByVal state As Object)
             For Each f In Application.OpenForms.Cast(Of Form)().ToList()
-                If f.GetType().Name.Contains("MessageBox") AndAlso f.Visible Then
-                    Dim text = CStr(f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(f))
+                If (f.GetType().Name.Contains("MessageBox") OrElse f.GetType().Name = "FormErrRecover") AndAlso f.Visible Then
+                    Dim field = f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
+                    Dim text = If(field Is Nothing, f.GetType().Name & ": " & f.Text, CStr(field.GetValue(f)))
                     f.BeginInvoke(Sub() f.DialogResult = _answer)
                     SyncLock Texts
                         If Not Texts.Contains(text) Then Texts.Add(text)
