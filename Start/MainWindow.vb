@@ -34,6 +34,8 @@ Public Class MainWindow
         Form16A.Dallalin_DeductorName = "Sample Traders"
         Form16A.Dallalin_Data = deductees.Tables("Deductee")
         Form16A.Dallalin_Is_Software_Registered = isRegistered
+        Form16A.Dallalin_RecordSelectionFormula = ""
+        Form16A.Dallalin_AllowSigning = False
         Form16A.Dallalin_PeriodFromDate = New Date(2009, 4, 1)
         Form16A.Dallalin_PeriodToDate = New Date(2010, 3, 31)
         Form16A.Dallalin_Quarters_Ack_Nos = {"QA0001", "QA0002", "QA0003", "QA0004"}
@@ -43,6 +45,7 @@ Public Class MainWindow
         Form16AMail.Dallalin_ProductID = "SkoryProd7"
         Form16AMail.Dallalin_IsRegistered = isRegistered
         Form16AMail.Dallalin_RegistrationForm = RegistrationForm
+        Form16AMail.Dallalin_AllowMailing = False
 
         Form16.Dallalin_Deductor = form16Data.Tables("Deductor")
         Form16.Dallalin_DatabasePath = Path.Combine(hostFolder, "form16.xml")
@@ -56,6 +59,7 @@ Public Class MainWindow
         Form16Mail.Dallalin_ProductID = "LorrenexProd1"
         Form16Mail.Dallalin_IsRegistered = isRegistered
         Form16Mail.Dallalin_RegistrationForm = RegistrationForm
+        Form16Mail.Dallalin_AllowMailing = False
 
         Dim layout As New TableLayoutPanel With {.ColumnCount = 2, .RowCount = 2, .AutoSize = True}
         layout.Controls.Add(Form16A, 0, 0)

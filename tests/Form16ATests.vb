@@ -20,4 +20,68 @@ Public Class Form16ATests
             Assert.That(wizard.Dallalin_Get_Dedutee_Certificate_Details.Rows.Count, [Is].EqualTo(4))
         End Using
     End Sub
+
+    ''' <summary>Runs the wizard from stage 1 to the end with the given settings and returns the output folder.</summary>
+    Private Shared Function Run(ByVal window As Start.MainWindow, ByVal setUp As Action(Of QuareVan.Dallalin_PDFGenerator)) As String
+        Dim wizard = window.Form16A
+        Dim folder = NewFolder()
+        setUp(wizard)
+        wizard.ButtonNext.PerformClick()
+        wizard.ButtonNext.PerformClick()
+        wizard.tbDestFolder.Text = folder
+        wizard.ProcessGrid()
+        RunDoWork(wizard)
+        Return folder
+    End Function
+
+    <Test>
+    Public Sub RecordWiseRunNamesEachCertificateByPidAndLogsIt()
+        Using window = OpenMainWindow()
+            Dim folder = Run(window, Sub(w)
+                                         w.chkRecord.Checked = True
+                                     End Sub)
+            Assert.That(Directory.GetFiles(folder, "*.pdf", SearchOption.AllDirectories).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f), [Is].EqualTo({"1.pdf", "2.pdf", "3.pdf", "4.pdf", "5.pdf"}))
+            StringAssert.Contains("{Payment.PID}=4", PdfText(Path.Combine(folder, "194C - Contractors", "4.pdf")))
+            Dim log As New DataSet
+            log.ReadXml(Path.Combine(TestContext.CurrentContext.TestDirectory, "F16ACreationLog.xml"))
+            Dim rows = log.Tables("F16ACreationLog").Rows
+            Assert.That(rows.Count, [Is].EqualTo(5))
+            Assert.That(rows(4)("CertificateNumber"), [Is].EqualTo("CERT/103/7"))
+            Assert.That(rows(4)("CertificatePath"), [Is].EqualTo(folder & "\194H - Commission\5.pdf"))
+        End Using
+    End Sub
+
+    <Test>
+    Public Sub CertificateNumberNamingUsesThePrefixAndTheGivenNumbers()
+        Using window = OpenMainWindow()
+            Dim folder = Run(window, Sub(w)
+                                         w.cmbPdfname.Text = "Certificate Number"
+                                         w.txtNarrateCertNo.Text = "TDS"
+                                     End Sub)
+            Assert.That(Directory.GetFiles(folder, "*.pdf", SearchOption.AllDirectories).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f),
+                        [Is].EqualTo({"CERT_103_7.pdf", "TDS_194C - Contractors_101_1.pdf", "TDS_194C - Contractors_102_3.pdf", "TDS_194J - Professional fees_102_2.pdf"}))
+        End Using
+    End Sub
+
+    <Test>
+    Public Sub OptionsChosenInTheWizardAreSavedAndReadBack()
+        Using window = OpenMainWindow()
+            Dim wizard = window.Form16A
+            wizard.txtFooterName.Text = "ACME TRADERS"
+            wizard.chkDuplicate.Checked = True
+            wizard.chkShowLogo.Checked = False
+            wizard.cmbPdfname.Text = "PAN"
+            wizard.ButtonNext.PerformClick()
+            wizard.ButtonNext.PerformClick()
+        End Using
+        Using window = OpenMainWindow()
+            Dim wizard = window.Form16A
+            Assert.That(wizard.txtFooterName.Text, [Is].EqualTo("ACME TRADERS"))
+            Assert.That(wizard.chkDuplicate.Checked, [Is].True)
+            Assert.That(wizard.chkShowLogo.Checked, [Is].False)
+            Assert.That(wizard.cmbPdfname.Text, [Is].EqualTo("PAN"))
+            Assert.That(wizard.CheckDSC.Enabled, [Is].False, "signing stays off without the entitlement")
+            File.Delete(QuareVan.ModuleMain.gOptionsXMLPath)
+        End Using
+    End Sub
 End Class

@@ -99,6 +99,8 @@ Public Class Dallalin_PDFGenerator
         ' If the default options file cannot be written, the rest of loading is skipped.
         If Not File.Exists(gOptionsXMLPath) Then CreateOptionsXML()
         If Not File.Exists(gOptionsXMLPath) Then Exit Sub
+        ' The module-level data set outlives the control, so rows of an earlier load are dropped first.
+        dtS.Clear()
         dtS.ReadXml(gOptionsXMLPath)
         gOptionsDT = dtS.Tables("Options")
         fillExistingOptions()
