@@ -32,11 +32,12 @@ Public Module Ui
         End Using
     End Function
 
-    ''' <summary>While in use, answers each message box that the code opens (on any thread) and keeps its text.</summary>
+    ''' <summary>While in use, answers each message box that the code opens (on any thread) and keeps its text, and starts each mailing dialog.</summary>
     Public Class MessageBoxAnswerer
         Implements IDisposable
         Public ReadOnly Texts As New List(Of String)
         Private ReadOnly _answer As DialogResult
+        Private ReadOnly _started As New List(Of Form)
         Private ReadOnly _timer As Threading.Timer
 
         Public Sub New(Optional ByVal answer As DialogResult = DialogResult.No)
@@ -46,6 +47,15 @@ Public Module Ui
 
         Private Sub AnswerOpenBoxes(ByVal state As Object)
             For Each f In Application.OpenForms.Cast(Of Form)().ToList()
+                If f.GetType().Name = "FormProcess" AndAlso f.Visible Then
+                    Dim start = CType(f.GetType().GetProperty("btnStart", BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(f), Button)
+                    SyncLock Texts
+                        If Not _started.Contains(f) Then
+                            _started.Add(f)
+                            f.BeginInvoke(Sub() start.PerformClick())
+                        End If
+                    End SyncLock
+                End If
                 If (f.GetType().Name.Contains("MessageBox") OrElse f.GetType().Name = "FormErrRecover") AndAlso f.Visible Then
                     Dim field = f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
                     Dim text = If(field Is Nothing, f.GetType().Name & ": " & f.Text, CStr(field.GetValue(f)))

@@ -236,6 +236,7 @@ LoadCompleted:
             End If
             gFromEmailAddress = TxtEmailAddress.Text
             gFormName = TxtEmailName.Text
+            gUserName = txtUserName.Text : gPwd = txtPwd.Text
             gStartMailing = True
             gCCEmailID = txtCCAddress.Text
             SaveEmailOptions()
@@ -251,6 +252,7 @@ LoadCompleted:
         If gStartMailing = True Then
             gIsFromOutLook = rbMSOutlook.Checked
             gIsFromSmtp = rbSMTP.Checked
+            FormProcess.obj = Me
             FormProcess.ShowDialog()
         End If
         
@@ -264,6 +266,7 @@ LoadCompleted:
             Exit Sub
         End If
         Dim isSend As Boolean
+        gUserName = txtUserName.Text : gPwd = txtPwd.Text
         Dim dt As New DataTable
         Dim i As Integer
         Dim errMsg As String = ""

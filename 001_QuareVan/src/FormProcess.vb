@@ -17,6 +17,8 @@ Public Class FormProcess
         End If
     End Sub
     Dim thrCreateForm16 As Thread
+    ' The e-mail control that opened this dialog, with the user's mailing settings.
+    Friend obj As New DallalinEmailControl
 
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
         If BackgroundWorker1.IsBusy = True Then
@@ -59,7 +61,7 @@ Public Class FormProcess
         pFilePath = gSignedPath
         Dim sc As DallalinEmailControl
         Dim sToAddress As String = ""
-        sc = New DallalinEmailControl
+        sc = obj
         Body = gBody
         If gDeducteeDetails Is Nothing Then Exit Sub
         dtDeductee = gDeducteeDetails

@@ -429,9 +429,10 @@ Module ModuleMain
                     myMailMessage.Attachments.Add(MyAttach)
                 End If
             Next
-            ' With this delivery method the message is written to the IIS pickup directory, not
-            ' handed to the SMTP host directly.
-            MySmtp.DeliveryMethod = SmtpDeliveryMethod.PickupDirectoryFromIis
+            ' With this delivery method the message is written to the pickup folder that the
+            ' SmtpPickupDirectory setting names, not handed to the SMTP host directly.
+            MySmtp.DeliveryMethod = SmtpDeliveryMethod.SpecifiedPickupDirectory
+            MySmtp.PickupDirectoryLocation = IO.Directory.CreateDirectory(IO.Path.Combine(My.Application.Info.DirectoryPath, System.Configuration.ConfigurationManager.AppSettings("SmtpPickupDirectory"))).FullName
             MySmtp.Send(myMailMessage)
             Return True
         Catch

@@ -9,7 +9,7 @@ Public Class FormProcess
     Dim gIsSMTPCred As Boolean = False
 
 
-    Dim obj As New DallalinEmailControl
+    Friend obj As New DallalinEmailControl
     Private Sub btnStart_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnStart.Click
         btnStart.Enabled = False
         ProgressBar1.Style = ProgressBarStyle.Continuous

@@ -1566,10 +1566,11 @@ SendToir:
                 oMessage.Attachments.Add(Attachments)
             Next
 
-            ' PickupDirectoryFromIis writes the message into the local IIS pickup folder instead
-            ' of connecting to strSMTPServer. So neither the server name nor SMTPServerPort
-            ' affects delivery.
-            [client].DeliveryMethod = System.Net.Mail.SmtpDeliveryMethod.PickupDirectoryFromIis
+            ' The message is written into the pickup folder that the SmtpPickupDirectory setting
+            ' names instead of connecting to strSMTPServer. So neither the server name nor
+            ' SMTPServerPort affects delivery.
+            [client].DeliveryMethod = System.Net.Mail.SmtpDeliveryMethod.SpecifiedPickupDirectory
+            [client].PickupDirectoryLocation = IO.Directory.CreateDirectory(IO.Path.Combine(My.Application.Info.DirectoryPath, System.Configuration.ConfigurationManager.AppSettings("SmtpPickupDirectory"))).FullName
 
             [client].Send(oMessage)
 
