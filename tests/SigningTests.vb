@@ -25,6 +25,8 @@ Public Class SigningTests
             wizard.ButtonNext.PerformClick()
             wizard.ProcessGrid()
             RunDoWork(wizard)
+            Dim log = Path.Combine(TestContext.CurrentContext.TestDirectory, "TDSCertificates_Generation.log")
+            If File.Exists(log) Then TestContext.WriteLine(File.ReadAllText(log))
             Return folder
         End Using
     End Function
