@@ -3,10 +3,11 @@ Imports System.IO
 <TestFixture, Apartment(Threading.ApartmentState.STA)>
 Public Class Form16Tests
     ''' <summary>Takes the wizard, as a user would, to the summary (stage 10) with signing off, and prepares stage 11.</summary>
-    Private Shared Function ToSummary(ByVal window As Start.MainWindow, ByVal turbo As Boolean) As String
+    Private Shared Function ToSummary(ByVal window As Start.MainWindow, ByVal turbo As Boolean, Optional ByVal with12BA As Boolean = True) As String
         Dim wizard = window.Form16
         Dim folder = NewFolder()
         wizard.CheckDSC.Checked = False
+        wizard.Check12BA.Checked = with12BA
         wizard.ButtonNext.PerformClick()
         wizard.tbSourceFolder.Text = folder
         wizard.tbDestFolder.Text = folder
@@ -48,6 +49,18 @@ Public Class Form16Tests
             Assert.That(second.Split(ChrW(12)).Length - 1, [Is].EqualTo(5))
             StringAssert.Contains("Employee_Serial_Number: E2", second)
             StringAssert.DoesNotContain("E1", second)
+        End Using
+    End Sub
+
+    <Test>
+    Public Sub TurboRunWithTheAnnexureAloneCutsOnePageFewer()
+        Using window = OpenMainWindow(), answers As New MessageBoxAnswerer
+            Dim folder = ToSummary(window, True, False)
+            RunDoWork(window.Form16)
+            Dim second = PdfText(Path.Combine(folder, "E2[BBBPD2222B].pdf"))
+            Assert.That(second.Split(ChrW(12)).Length - 1, [Is].EqualTo(4))
+            StringAssert.Contains("Employee_Serial_Number: E2", second)
+            StringAssert.Contains("Employee_Serial_Number: E3", PdfText(Path.Combine(folder, "E3[CCCPJ3333C].pdf")))
         End Using
     End Sub
 End Class

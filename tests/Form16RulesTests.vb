@@ -1,0 +1,40 @@
+Imports System.IO
+
+<TestFixture, Apartment(Threading.ApartmentState.STA)>
+Public Class Form16RulesTests
+    <TestCase(0, "Rupees Zero Only")>
+    <TestCase(1, "Rupee One Only")>
+    <TestCase(12345678, "Rupees One Crore Twenty Three Lakh Forty Five Thousand Six Hundred Seventy Eight Only")>
+    <TestCase(10005000, "Rupees One Crore Five Thousand Only")>
+    <TestCase(12.5, "Rupees Twelve and Paise Fifty Only")>
+    <TestCase(1.239, "Rupee One and Paise Twenty Three Only")>
+    Public Sub NumToWordsReadsIndianAmounts(ByVal amount As Decimal, ByVal words As String)
+        Assert.That(System.Text.RegularExpressions.Regex.Replace(CytaTra.ModuleMain.numtowords(amount), " +", " "), [Is].EqualTo(words))
+    End Sub
+
+    <Test>
+    Public Sub LoadOptionsWritesTheDefaultFileWithItsSchema()
+        File.Delete(CytaTra.ModuleMain.gOptionsPath)
+        Assert.That(CytaTra.ModuleMain.Load_Options(), [Is].Empty)
+        Dim options = CytaTra.ModuleMain.gOptionsDt
+        Assert.That(options.Columns("IsForm12BA").DataType, [Is].EqualTo(GetType(Boolean)))
+        Assert.That(options.Rows(0)("IsSign"), [Is].True)
+        Assert.That(options.Rows(0)("IsShareData"), [Is].True)
+        Assert.That(options.Rows(0)("Form16TextHeader"), [Is].EqualTo("do hereby certify that a sum of "))
+    End Sub
+
+    <Test>
+    Public Sub OptionsSavedByTheWizardAreReadBack()
+        Using window = OpenMainWindow()
+            window.Form16.txt80GSubject.Text = "PM Relief Fund"
+            window.Form16.chkTurbo.Checked = False
+            window.Form16.CheckBoxSharedata.Checked = False
+            window.Form16.SaveOptions()
+        End Using
+        Using window = OpenMainWindow()
+            Assert.That(window.Form16.txt80GSubject.Text, [Is].EqualTo("PM Relief Fund"))
+            Assert.That(CytaTra.ModuleMain.gOptionsDt.Rows(0)("IsShareData"), [Is].False)
+        End Using
+        File.Delete(CytaTra.ModuleMain.gOptionsPath)
+    End Sub
+End Class
