@@ -17,7 +17,7 @@ Public Class MainWindow
 
     Public Sub New(ByVal hostFolder As String)
         Text = "TDS Certificates"
-        ClientSize = New Size(1200, 760)
+        ClientSize = New Size(1290, 960)
         AutoScroll = True
         Dim deductees As New DataSet
         deductees.ReadXml(Path.Combine(hostFolder, "deductees.xml"))

@@ -1016,8 +1016,8 @@ SendToir:
             "    </xs:element>" & _
             "  </xs:schema>" & _
             "  <Options>" & _
-            "    <UnsignedPDFPath>""C:\Dallalin\Form16\" & Left(AYear, 4) & "\" & DeductorName & "\Unsigned""</UnsignedPDFPath>" & _
-            "    <SignedPDFPath>""C:\Dallalin\Form16\" & Left(AYear, 4) & "\" & DeductorName & "\Signed""</SignedPDFPath>" & _
+            "    <UnsignedPDFPath>C:/Dallalin/Form16/" & Left(AYear, 4) & "/" & DeductorName & "/Unsigned</UnsignedPDFPath>" & _
+            "    <SignedPDFPath>C:/Dallalin/Form16/" & Left(AYear, 4) & "/" & DeductorName & "/Signed</SignedPDFPath>" & _
             "    <IsForm12BA>true</IsForm12BA>" & _
             "    <IsSalaryAnnx>true</IsSalaryAnnx>" & _
             "    <IsSalaryAnnxOrTable>true</IsSalaryAnnxOrTable>" & _
