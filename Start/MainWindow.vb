@@ -13,7 +13,7 @@ Public Class MainWindow
     Public ReadOnly Form16 As New CytaTra.Dallalin_Form16
     Public ReadOnly Form16Mail As New CytaTra.DallalinEmailControl
     Public ReadOnly Registration As New QuareVan.Dallalin_Registration
-    Public ReadOnly RegistrationForm As New Form With {.Text = "Registration", .ClientSize = New Size(545, 449)}
+    Public ReadOnly RegistrationForm As New Form With {.Text = "Registration"}
 
     Public Sub New(ByVal hostFolder As String)
         Text = "TDS Certificates"
@@ -23,6 +23,7 @@ Public Class MainWindow
         deductees.ReadXml(Path.Combine(hostFolder, "deductees.xml"))
         Dim form16Data As New DataSet
         form16Data.ReadXml(Path.Combine(hostFolder, "form16.xml"))
+        RegistrationForm.ClientSize = Registration.Size
         Registration.Dock = DockStyle.Fill
         RegistrationForm.Controls.Add(Registration)
         Registration.Dallalin_CertificatePath = Path.Combine(hostFolder, "licence")
