@@ -37,4 +37,17 @@ Public Class Form16RulesTests
         End Using
         File.Delete(CytaTra.ModuleMain.gOptionsPath)
     End Sub
+
+    <Test>
+    Public Sub EarlierModuleExportsThroughExportOptions()
+        Dim pdf = Path.Combine(NewFolder(), "E2.pdf")
+        CytaTra.ModuleMain.Load_Options()
+        GalmeLio.ModuleMain.gOptionsDt = CytaTra.ModuleMain.gOptionsDt
+        GalmeLio.ModuleMain.gTotalTDSTotalTaxPaidOnPerquisite = "10050.50"
+        GalmeLio.ModuleMain.report.Load(Path.Combine(TestContext.CurrentContext.TestDirectory, "data", "format", "NewForm16_2010.Sef"))
+        Using answers As New MessageBoxAnswerer
+            Assert.That(GalmeLio.ModuleMain.GenerateForm16("E2", pdf), [Is].Empty, String.Join(" / ", answers.Texts))
+        End Using
+        StringAssert.Contains("{F16.Employee_Serial_Number}='E2'", PdfText(pdf))
+    End Sub
 End Class
