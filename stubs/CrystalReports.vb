@@ -49,6 +49,16 @@ Namespace CrystalDecisions.Shared
 End Namespace
 
 Namespace CrystalDecisions.CrystalReports.Engine
+    Friend Module Lookup
+        ''' <summary>The item whose name matches (case aside); a name that the template lacks fails.</summary>
+        Friend Function Named(Of T)(items As IEnumerable(Of T), nameOfItem As Func(Of T, String), name As String, missing As String) As T
+            For Each item In items
+                If String.Equals(nameOfItem(item), name, StringComparison.OrdinalIgnoreCase) Then Return item
+            Next
+            Throw New ArgumentException(missing)
+        End Function
+    End Module
+
     Public Class ObjectFormat
         Public Property EnableSuppress As Boolean
         Public Property HorizontalAlignment As CrystalDecisions.Shared.Alignment
@@ -102,10 +112,7 @@ Namespace CrystalDecisions.CrystalReports.Engine
         Friend ReadOnly List As New List(Of ReportObject)
         Default Public ReadOnly Property Item(name As String) As ReportObject
             Get
-                For Each o In List
-                    If String.Equals(o.Name, name, StringComparison.OrdinalIgnoreCase) Then Return o
-                Next
-                Throw New ArgumentException("The report object '" & name & "' is not in this section.")
+                Return Named(List, Function(o) o.Name, name, "The report object '" & name & "' is not in this section.")
             End Get
         End Property
     End Class
@@ -173,10 +180,7 @@ Namespace CrystalDecisions.CrystalReports.Engine
         Friend ReadOnly List As New List(Of Table)
         Default Public ReadOnly Property Item(name As String) As Table
             Get
-                For Each t In List
-                    If String.Equals(t.Name, name, StringComparison.OrdinalIgnoreCase) Then Return t
-                Next
-                Throw New ArgumentException("The report has no table '" & name & "'.")
+                Return Named(List, Function(t) t.Name, name, "The report has no table '" & name & "'.")
             End Get
         End Property
     End Class
@@ -190,10 +194,7 @@ Namespace CrystalDecisions.CrystalReports.Engine
         Friend ReadOnly List As New List(Of ReportDocument)
         Default Public ReadOnly Property Item(name As String) As ReportDocument
             Get
-                For Each r In List
-                    If String.Equals(r.Name, name, StringComparison.OrdinalIgnoreCase) Then Return r
-                Next
-                Throw New ArgumentException("The report has no subreport '" & name & "'.")
+                Return Named(List, Function(r) r.Name, name, "The report has no subreport '" & name & "'.")
             End Get
         End Property
         Public Function GetEnumerator() As IEnumerator(Of ReportDocument) Implements IEnumerable(Of ReportDocument).GetEnumerator

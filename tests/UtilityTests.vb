@@ -38,7 +38,8 @@ Public Class UtilityTests
                 Application.DoEvents()
                 Threading.Thread.Sleep(50)
             Loop
-            Assert.That(registration.TextBoxECID.Text, [Is].EqualTo(File.ReadAllText("/etc/machine-id").Trim().ToUpperInvariant()))
+            Dim machineId = If(File.Exists("/etc/machine-id"), File.ReadAllText("/etc/machine-id").Trim().ToUpperInvariant(), "")
+            Assert.That(registration.TextBoxECID.Text, [Is].EqualTo(If(machineId <> "", machineId, Environment.MachineName)))
             Assert.That(registration.TextBox7.Text, [Is].Not.Empty)
             registration.TextBoxPIN.Text = "1234-5678"
             registration.TextBoxRID.Text = "RID-0001"
