@@ -23,7 +23,10 @@ Public Class Form16Tests
     Public Sub NormalRunWritesEachEmployeesForm16WithTheAmountInWords()
         Using window = OpenMainWindow(), answers As New MessageBoxAnswerer
             Dim folder = ToSummary(window, False)
+            ' Stage 11 (Finish) builds this pattern from the attachment folder, prefix and suffix.
+            CytaTra.ModuleMain.PDFAttach = Path.Combine(HostFolder, "attachments") & "\Investment_<EmpNo>.txt"
             RunDoWork(window.Form16)
+            CytaTra.ModuleMain.PDFAttach = ""
             Dim files = Directory.GetFiles(folder, "*.pdf").Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f).ToArray()
             Assert.That(files, [Is].EqualTo({"E1[AAAPM1111A].pdf", "E2[BBBPD2222B].pdf", "E3[CCCPJ3333C].pdf"}))
             Dim text = PdfText(Path.Combine(folder, files(2)))
@@ -31,6 +34,8 @@ Public Class Form16Tests
             StringAssert.Contains("Rs. 2345678 (RUPEES TWENTY THREE LAKH FORTY FIVE THOUSAND SIX HUNDRED SEVENTY EIGHT ONLY)", text.Replace(vbLf, " "))
             StringAssert.Contains("Unregistered Version", text)
             Assert.That(window.Form16.Dallalin_Output.Rows.Count, [Is].EqualTo(3))
+            StringAssert.Contains("Investment_E1.txt", PdfAttachments(Path.Combine(folder, files(0))))
+            StringAssert.Contains("0 embedded files", PdfAttachments(Path.Combine(folder, files(1))))
         End Using
     End Sub
 

@@ -21,6 +21,16 @@ Public Module Ui
         Return args
     End Function
 
+    ''' <summary>The files embedded in a PDF, as poppler's pdfdetach lists them.</summary>
+    Public Function PdfAttachments(ByVal file As String) As String
+        Dim info As New ProcessStartInfo("pdfdetach", "-list """ & file & """") With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Using p = Process.Start(info)
+            Dim text = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Return text
+        End Using
+    End Function
+
     ''' <summary>The text of a PDF, read by poppler's pdftotext.</summary>
     Public Function PdfText(ByVal file As String, Optional ByVal password As String = "") As String
         Dim info As New ProcessStartInfo("pdftotext", If(password = "", "", "-upw " & password & " ") & """" & file & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
