@@ -16,6 +16,7 @@ Public Class StartTests
             Assert.That(window.Form16A.Dallalin_AllowSigning, [Is].False)
             Assert.That(window.Form16AMail.Dallalin_AllowMailing, [Is].False)
             Assert.That(window.Form16A.Dallalin_Data.Rows.Count, [Is].EqualTo(5))
+            Assert.That(window.Form16.PictureBox1.Image, [Is].Not.Null, "the forms' resources load")
         End Using
     End Sub
 End Class
