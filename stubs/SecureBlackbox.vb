@@ -80,7 +80,7 @@ Namespace SBX509
                 p.D = Pad(p.D, n) : p.P = Pad(p.P, n \ 2) : p.Q = Pad(p.Q, n \ 2) : p.DP = Pad(p.DP, n \ 2) : p.DQ = Pad(p.DQ, n \ 2) : p.InverseQ = Pad(p.InverseQ, n \ 2)
                 Dim key As New RSACryptoServiceProvider
                 key.ImportParameters(p)
-                Certificate = Certificate.CopyWithPrivateKey(key)
+                Certificate = Certificate.CopyWithPrivateKey(New MinimalRsa(key))
             End If
         End Sub
 
@@ -146,6 +146,61 @@ Namespace SBX509
             Buffer.BlockCopy(value, 0, r, length - value.Length, value.Length)
             Return r
         End Function
+
+        ''' <summary>
+        ''' An RSA key that exports its numbers without leading zero bytes. Mono's certificates (BoringSSL
+        ''' underneath) drop a private key whose numbers come with leading zeros, as the framework's RSA
+        ''' exports them when a number is shorter than its field.
+        ''' </summary>
+        Private Class MinimalRsa
+            Inherits RSA
+            Private ReadOnly _key As RSA
+            Sub New(key As RSA)
+                _key = key
+                KeySizeValue = key.KeySize
+            End Sub
+            Private Shared Function Trim(value As Byte()) As Byte()
+                If value Is Nothing Then Return Nothing
+                Dim i = 0
+                Do While i < value.Length - 1 AndAlso value(i) = 0
+                    i += 1
+                Loop
+                Return value.Skip(i).ToArray()
+            End Function
+            Public Overrides Function ExportParameters(includePrivateParameters As Boolean) As RSAParameters
+                Dim p = _key.ExportParameters(includePrivateParameters)
+                p.Modulus = Trim(p.Modulus) : p.D = Trim(p.D) : p.P = Trim(p.P) : p.Q = Trim(p.Q)
+                p.DP = Trim(p.DP) : p.DQ = Trim(p.DQ) : p.InverseQ = Trim(p.InverseQ)
+                Return p
+            End Function
+            Public Overrides Sub ImportParameters(parameters As RSAParameters)
+                _key.ImportParameters(parameters)
+            End Sub
+            Public Overrides Function SignHash(hash As Byte(), hashAlgorithm As HashAlgorithmName, padding As RSASignaturePadding) As Byte()
+                Return _key.SignHash(hash, hashAlgorithm, padding)
+            End Function
+            Public Overrides Function VerifyHash(hash As Byte(), signature As Byte(), hashAlgorithm As HashAlgorithmName, padding As RSASignaturePadding) As Boolean
+                Return _key.VerifyHash(hash, signature, hashAlgorithm, padding)
+            End Function
+            Public Overrides Function Encrypt(data As Byte(), padding As RSAEncryptionPadding) As Byte()
+                Return _key.Encrypt(data, padding)
+            End Function
+            Public Overrides Function Decrypt(data As Byte(), padding As RSAEncryptionPadding) As Byte()
+                Return _key.Decrypt(data, padding)
+            End Function
+            Protected Overrides Function HashData(data As Byte(), offset As Integer, count As Integer, hashAlgorithm As HashAlgorithmName) As Byte()
+                Using h = IncrementalHash.CreateHash(hashAlgorithm)
+                    h.AppendData(data, offset, count)
+                    Return h.GetHashAndReset()
+                End Using
+            End Function
+            Protected Overrides Function HashData(data As Stream, hashAlgorithm As HashAlgorithmName) As Byte()
+                Using m As New MemoryStream
+                    data.CopyTo(m)
+                    Return HashData(m.ToArray(), 0, CInt(m.Length), hashAlgorithm)
+                End Using
+            End Function
+        End Class
 
         ''' <summary>Reads the few DER elements of an RSA key.</summary>
         Private Class DerReader
@@ -385,6 +440,7 @@ Namespace SBPDF
 
         Public Sub SignAndEncrypt()
             If _source Is Nothing Then Throw New InvalidOperationException("No document is open.")
+            PdfFonts.Register()
             Using doc = PdfReader.Open(New MemoryStream(_source), PdfDocumentOpenMode.Modify)
                 Dim pwd = TryCast(EncryptionHandler, SBPDFSecurity.TElPDFPasswordSecurityHandler)
                 If pwd IsNot Nothing Then

@@ -60,7 +60,13 @@ Public Module Certificates
         Private ReadOnly _key As Security.Cryptography.RSACryptoServiceProvider
 
         Public Sub New(ByVal commonName As String)
-            _cert = New Security.Cryptography.X509Certificates.X509Certificate2(MakePfx(commonName, "pw"), "pw", Security.Cryptography.X509Certificates.X509KeyStorageFlags.Exportable)
+            ' Mono drops the private key of a stored certificate when one of the key's numbers is shorter than
+            ' its field (it reaches BoringSSL with a leading zero), so the test takes a key without such a number.
+            Do
+                _cert = New Security.Cryptography.X509Certificates.X509Certificate2(MakePfx(commonName, "pw"), "pw", Security.Cryptography.X509Certificates.X509KeyStorageFlags.Exportable)
+                Dim p = CType(_cert.PrivateKey, Security.Cryptography.RSA).ExportParameters(True)
+                If {p.D, p.P, p.Q, p.DP, p.DQ, p.InverseQ}.All(Function(n) n(0) <> 0) Then Exit Do
+            Loop
             ' Mono's store keeps only the certificate (certs/MY/tbp-HASH.cer); reading it back, Mono takes
             ' the private key from the key container named HASH: the upper-case hex digest, by the
             ' signature's hash algorithm, of the certificate's to-be-signed part. The key is put there first.

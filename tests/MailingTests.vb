@@ -117,7 +117,6 @@ Public Class MailingTests
         Using answers As New MessageBoxAnswerer(DialogResult.Yes), window = OpenMainWindow()
             window.Form16AMail.OK_Button.PerformClick()
             window.Form16Mail.btnTestSendMail.PerformClick()
-            Threading.Thread.Sleep(600)
             Assert.That(answers.Texts.Where(Function(t) t.StartsWith("Service not available for you.")).Count(), [Is].EqualTo(1))
             Assert.That(Directory.GetDirectories(_outbox), [Is].Empty)
         End Using

@@ -81,7 +81,7 @@ Public Class SigningTests
                 wizard.ProcessGrid()
                 RunDoWork(wizard)
                 Dim file = Path.Combine(folder, "signed", "E2[BBBPD2222B].pdf")
-                StringAssert.Contains("Signer Certificate Common Name: Form16 Signer", PdfSig(file, "02021985"))
+                StringAssert.Contains("Signer Certificate Common Name: Form16 Signer", PdfSig(file, "02021985"), String.Join(" / ", answers.Texts))
                 Assert.Throws(Of IOException)(Sub() PdfText(file, "BBBPD2222B"))
                 StringAssert.Contains("Unregistered Version | Digitally Signed", PdfText(file, "02021985"))
             End Using

@@ -1,9 +1,5 @@
-Imports System.IO
-
 <TestFixture, Apartment(Threading.ApartmentState.STA)>
 Public Class StartTests
-    Private Shared ReadOnly HostFolder As String = Path.Combine(TestContext.CurrentContext.TestDirectory, "host")
-
     <Test>
     Public Sub MainWindowHoldsTheFourControlsAndGrantsNothing()
         Using window As New Start.MainWindow(HostFolder)

@@ -56,7 +56,6 @@ Public Class UtilityTests
         Try
             Using answers As New MessageBoxAnswerer
                 Assert.That(QuareVan.ModuleMain.sendMAPImail("a@example.com", "A", "b@example.com", "B", "S", "Body"), [Is].False)
-                Threading.Thread.Sleep(500)
                 StringAssert.Contains("80080005", QuareVan.ModuleMain.gErrMail)
                 Assert.That(answers.Texts, Has.Some.StartsWith("FormErrRecover"))
             End Using
