@@ -6,12 +6,8 @@ Public Class Form16ATests
     Public Sub WizardWritesOneUnregisteredCertificatePerDeducteeAndSection()
         Using window = OpenMainWindow()
             Dim wizard = window.Form16A
-            Dim folder = NewFolder()
-            wizard.ButtonNext.PerformClick()
-            wizard.ButtonNext.PerformClick()
-            wizard.tbDestFolder.Text = folder
-            wizard.ProcessGrid()
-            RunDoWork(wizard)
+            Dim folder = Run(window, Sub(w)
+                                     End Sub)
             Dim files = Directory.GetFiles(folder, "*.pdf", SearchOption.AllDirectories).Select(Function(f) f.Substring(folder.Length + 1)).OrderBy(Function(f) f).ToArray()
             Assert.That(files, [Is].EqualTo({"194C - Contractors/1_[AAAPR1234A]_101.pdf", "194C - Contractors/4_[BBBPS5678B]_102.pdf", "194H - Commission/5_[CCCPI9012C]_103.pdf", "194J - Professional fees/3_[BBBPS5678B]_102.pdf"}))
             Dim text = PdfText(Path.Combine(folder, files(0)))
