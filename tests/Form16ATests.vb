@@ -6,8 +6,7 @@ Public Class Form16ATests
     Public Sub WizardWritesOneUnregisteredCertificatePerDeducteeAndSection()
         Using window = OpenMainWindow()
             Dim wizard = window.Form16A
-            Dim folder = Run(window, Sub(w)
-                                     End Sub)
+            Dim folder = Run(window)
             Dim files = Directory.GetFiles(folder, "*.pdf", SearchOption.AllDirectories).Select(Function(f) f.Substring(folder.Length + 1)).OrderBy(Function(f) f).ToArray()
             Assert.That(files, [Is].EqualTo({"194C - Contractors/1_[AAAPR1234A]_101.pdf", "194C - Contractors/4_[BBBPS5678B]_102.pdf", "194H - Commission/5_[CCCPI9012C]_103.pdf", "194J - Professional fees/3_[BBBPS5678B]_102.pdf"}))
             Dim text = PdfText(Path.Combine(folder, files(0)))
@@ -18,10 +17,10 @@ Public Class Form16ATests
     End Sub
 
     ''' <summary>Runs the wizard from stage 1 to the end with the given settings and returns the output folder.</summary>
-    Private Shared Function Run(ByVal window As Start.MainWindow, ByVal setUp As Action(Of QuareVan.Dallalin_PDFGenerator)) As String
+    Private Shared Function Run(ByVal window As Start.MainWindow, Optional ByVal setUp As Action(Of QuareVan.Dallalin_PDFGenerator) = Nothing) As String
         Dim wizard = window.Form16A
         Dim folder = NewFolder()
-        setUp(wizard)
+        If setUp IsNot Nothing Then setUp(wizard)
         wizard.ButtonNext.PerformClick()
         wizard.ButtonNext.PerformClick()
         wizard.tbDestFolder.Text = folder
