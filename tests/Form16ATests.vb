@@ -5,8 +5,8 @@ Public Class Form16ATests
     <Test>
     Public Sub WizardWritesOneUnregisteredCertificatePerDeducteeAndSection()
         Using window = OpenMainWindow()
-            Dim wizard = window.Form16A
-            Dim folder = Run(window)
+            Dim wizard = Run(window)
+            Dim folder = wizard.tbDestFolder.Text
             Dim files = Directory.GetFiles(folder, "*.pdf", SearchOption.AllDirectories).Select(Function(f) f.Substring(folder.Length + 1)).OrderBy(Function(f) f).ToArray()
             Assert.That(files, [Is].EqualTo({"194C - Contractors/1_[AAAPR1234A]_101.pdf", "194C - Contractors/4_[BBBPS5678B]_102.pdf", "194H - Commission/5_[CCCPI9012C]_103.pdf", "194J - Professional fees/3_[BBBPS5678B]_102.pdf"}))
             Dim text = PdfText(Path.Combine(folder, files(0)))
@@ -16,25 +16,42 @@ Public Class Form16ATests
         End Using
     End Sub
 
-    ''' <summary>Runs the wizard from stage 1 to the end with the given settings and returns the output folder.</summary>
-    Private Shared Function Run(ByVal window As Start.MainWindow, Optional ByVal setUp As Action(Of QuareVan.Dallalin_PDFGenerator) = Nothing) As String
-        Dim wizard = window.Form16A
-        Dim folder = NewFolder()
+    ''' <summary>
+    ''' Opens the Form 16A wizard from the main window and runs it from stage 1 to the end with the given settings,
+    ''' into a new folder or, with useDefaultFolder, into the wizard's default folder; returns the wizard.
+    ''' </summary>
+    Friend Shared Function Run(ByVal window As Start.MainWindow, Optional ByVal setUp As Action(Of QuareVan.Dallalin_PDFGenerator) = Nothing, Optional ByVal useDefaultFolder As Boolean = False) As QuareVan.Dallalin_PDFGenerator
+        Dim wizard = window.OpenForm16A()
         If setUp IsNot Nothing Then setUp(wizard)
         wizard.ButtonNext.PerformClick()
         wizard.ButtonNext.PerformClick()
-        wizard.tbDestFolder.Text = folder
+        If Not useDefaultFolder Then wizard.tbDestFolder.Text = NewFolder()
         wizard.ProcessGrid()
         RunDoWork(wizard)
-        Return folder
+        Return wizard
     End Function
+
+    <Test>
+    Public Sub DefaultFolderIsTheHostFoldersDeductorAndTheHostsPeriodIsPrinted()
+        Dim host = NewFolder()
+        IO.File.WriteAllText(Path.Combine(host, "deductees.xml"), IO.File.ReadAllText(Path.Combine(HostFolder, "deductees.xml")).Replace("<Name>Sample Traders</Name>", "<Name>Other Works</Name>").Replace("QA0003", "OW0003").Replace("2010-03-31", "2010-03-30"))
+        UseAFreshProgramFolder()
+        Using window = OpenMainWindow(host)
+            Run(window, useDefaultFolder:=True)
+        End Using
+        Dim file = "C:/Dallalin/Form16A/Signed/Other Works/194H - Commission/5_[CCCPI9012C]_103.pdf"
+        Assert.That(IO.File.Exists(file), [Is].True, String.Join(", ", Directory.GetFiles("C:", "*.pdf", SearchOption.AllDirectories)))
+        Dim text = PdfText(file)
+        StringAssert.Contains("OW0003", text)
+        StringAssert.Contains("03/30/2010", text)
+    End Sub
 
     <Test>
     Public Sub RecordWiseRunNamesEachCertificateByPidAndLogsIt()
         Using window = OpenMainWindow()
             Dim folder = Run(window, Sub(w)
                                          w.chkRecord.Checked = True
-                                     End Sub)
+                                     End Sub).tbDestFolder.Text
             Assert.That(Directory.GetFiles(folder, "*.pdf", SearchOption.AllDirectories).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f), [Is].EqualTo({"1.pdf", "2.pdf", "3.pdf", "4.pdf", "5.pdf"}))
             StringAssert.Contains("{Payment.PID}=4", PdfText(Path.Combine(folder, "194C - Contractors", "4.pdf")))
             Dim log As New DataSet
@@ -52,7 +69,7 @@ Public Class Form16ATests
             Dim folder = Run(window, Sub(w)
                                          w.cmbPdfname.Text = "Certificate Number"
                                          w.txtNarrateCertNo.Text = "TDS"
-                                     End Sub)
+                                     End Sub).tbDestFolder.Text
             Assert.That(Directory.GetFiles(folder, "*.pdf", SearchOption.AllDirectories).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f),
                         [Is].EqualTo({"CERT_103_7.pdf", "TDS_194C - Contractors_101_1.pdf", "TDS_194C - Contractors_102_3.pdf", "TDS_194J - Professional fees_102_2.pdf"}))
         End Using
@@ -61,16 +78,14 @@ Public Class Form16ATests
     <Test>
     Public Sub OptionsChosenInTheWizardAreSavedAndReadBack()
         Using window = OpenMainWindow()
-            Dim wizard = window.Form16A
+            Dim wizard = window.OpenForm16A()
             wizard.txtFooterName.Text = "ACME TRADERS"
             wizard.chkDuplicate.Checked = True
             wizard.chkShowLogo.Checked = False
             wizard.cmbPdfname.Text = "PAN"
             wizard.ButtonNext.PerformClick()
             wizard.ButtonNext.PerformClick()
-        End Using
-        Using window = OpenMainWindow()
-            Dim wizard = window.Form16A
+            wizard = window.OpenForm16A()
             Assert.That(wizard.txtFooterName.Text, [Is].EqualTo("ACME TRADERS"))
             Assert.That(wizard.chkDuplicate.Checked, [Is].True)
             Assert.That(wizard.chkShowLogo.Checked, [Is].False)

@@ -26,13 +26,12 @@ Public Class Form16RulesTests
     <Test>
     Public Sub OptionsSavedByTheWizardAreReadBack()
         Using window = OpenMainWindow()
-            window.Form16.txt80GSubject.Text = "PM Relief Fund"
-            window.Form16.chkTurbo.Checked = False
-            window.Form16.CheckBoxSharedata.Checked = False
-            window.Form16.SaveOptions()
-        End Using
-        Using window = OpenMainWindow()
-            Assert.That(window.Form16.txt80GSubject.Text, [Is].EqualTo("PM Relief Fund"))
+            Dim wizard = window.OpenForm16()
+            wizard.txt80GSubject.Text = "PM Relief Fund"
+            wizard.chkTurbo.Checked = False
+            wizard.CheckBoxSharedata.Checked = False
+            wizard.SaveOptions()
+            Assert.That(window.OpenForm16().txt80GSubject.Text, [Is].EqualTo("PM Relief Fund"))
             Assert.That(CytaTra.ModuleMain.gOptionsDt.Rows(0)("IsShareData"), [Is].False)
         End Using
         File.Delete(CytaTra.ModuleMain.gOptionsPath)

@@ -2,30 +2,46 @@ Imports System.IO
 
 <TestFixture, Apartment(Threading.ApartmentState.STA)>
 Public Class Form16Tests
-    ''' <summary>Takes the wizard, as a user would, to the summary (stage 10) with signing off, and prepares stage 11.</summary>
-    Private Shared Function ToSummary(ByVal window As Start.MainWindow, ByVal turbo As Boolean, Optional ByVal with12BA As Boolean = True) As String
-        Dim wizard = window.Form16
-        Dim folder = NewFolder()
+    ''' <summary>
+    ''' Opens the Form 16 wizard from the main window and takes it, as a user would, to the summary (stage 10) with
+    ''' signing off and both folders set to a new folder (or left at their defaults), and prepares stage 11.
+    ''' </summary>
+    Private Shared Function ToSummary(ByVal window As Start.MainWindow, ByVal turbo As Boolean, Optional ByVal with12BA As Boolean = True, Optional ByVal useDefaultFolders As Boolean = False) As CytaTra.Dallalin_Form16
+        Dim wizard = window.OpenForm16()
         wizard.CheckDSC.Checked = False
         wizard.Check12BA.Checked = with12BA
         wizard.ButtonNext.PerformClick()
-        wizard.tbSourceFolder.Text = folder
-        wizard.tbDestFolder.Text = folder
+        If Not useDefaultFolders Then
+            wizard.tbSourceFolder.Text = NewFolder()
+            wizard.tbDestFolder.Text = wizard.tbSourceFolder.Text
+        End If
         For i = 1 To 5
             wizard.ButtonNext.PerformClick()
         Next
         wizard.chkTurbo.Checked = turbo
         wizard.ProcessGrid()
-        Return folder
+        Return wizard
     End Function
+
+    <Test>
+    Public Sub DefaultFoldersAndTheForm12BATextNameTheHostsDeductor()
+        UseAFreshProgramFolder()
+        Using window = OpenMainWindow(), answers As New MessageBoxAnswerer
+            Dim wizard = ToSummary(window, False, useDefaultFolders:=True)
+            StringAssert.EndsWith("do hereby declare on behalf of SAMPLE TRADERS PVT LTD", wizard.txt12BAText1.Text)
+            RunDoWork(wizard)
+            Assert.That(File.Exists("C:/Dallalin/Form16/2010/Sample Traders Pvt Ltd/Unsigned/E1[AAAPM1111A].pdf"), [Is].True, String.Join(", ", Directory.GetFiles("C:", "*", SearchOption.AllDirectories)))
+        End Using
+    End Sub
 
     <Test>
     Public Sub NormalRunWritesEachEmployeesForm16WithTheAmountInWords()
         Using window = OpenMainWindow(), answers As New MessageBoxAnswerer
-            Dim folder = ToSummary(window, False)
+            Dim wizard = ToSummary(window, False)
+            Dim folder = wizard.tbSourceFolder.Text
             ' Stage 11 (Finish) builds this pattern from the attachment folder, prefix and suffix.
             CytaTra.ModuleMain.PDFAttach = Path.Combine(HostFolder, "attachments") & "\Investment_<EmpNo>.txt"
-            RunDoWork(window.Form16)
+            RunDoWork(wizard)
             CytaTra.ModuleMain.PDFAttach = ""
             Dim files = Directory.GetFiles(folder, "*.pdf").Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f).ToArray()
             Assert.That(files, [Is].EqualTo({"E1[AAAPM1111A].pdf", "E2[BBBPD2222B].pdf", "E3[CCCPJ3333C].pdf"}))
@@ -33,7 +49,7 @@ Public Class Form16Tests
             StringAssert.Contains("{F16.Employee_Serial_Number}='E3'", text)
             StringAssert.Contains("Rs. 2345678 (RUPEES TWENTY THREE LAKH FORTY FIVE THOUSAND SIX HUNDRED SEVENTY EIGHT ONLY)", text.Replace(vbLf, " "))
             StringAssert.Contains("Unregistered Version", text)
-            Assert.That(window.Form16.Dallalin_Output.Rows.Count, [Is].EqualTo(3))
+            Assert.That(wizard.Dallalin_Output.Rows.Count, [Is].EqualTo(3))
             StringAssert.Contains("Investment_E1.txt", PdfAttachments(Path.Combine(folder, files(0))))
             StringAssert.Contains("0 embedded files", PdfAttachments(Path.Combine(folder, files(1))))
         End Using
@@ -42,8 +58,9 @@ Public Class Form16Tests
     <Test>
     Public Sub TurboRunSplitsTheBatchIntoEachEmployeesPages()
         Using window = OpenMainWindow(), answers As New MessageBoxAnswerer
-            Dim folder = ToSummary(window, True)
-            RunDoWork(window.Form16)
+            Dim wizard = ToSummary(window, True)
+            Dim folder = wizard.tbSourceFolder.Text
+            RunDoWork(wizard)
             Dim files = Directory.GetFiles(folder, "*.pdf").Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f).ToArray()
             Assert.That(files, [Is].EqualTo({"E1[AAAPM1111A].pdf", "E2[BBBPD2222B].pdf", "E3[CCCPJ3333C].pdf"}))
             Dim first = PdfText(Path.Combine(folder, files(0)))
@@ -60,8 +77,9 @@ Public Class Form16Tests
     <Test>
     Public Sub TurboRunWithTheAnnexureAloneCutsOnePageFewer()
         Using window = OpenMainWindow(), answers As New MessageBoxAnswerer
-            Dim folder = ToSummary(window, True, False)
-            RunDoWork(window.Form16)
+            Dim wizard = ToSummary(window, True, False)
+            Dim folder = wizard.tbSourceFolder.Text
+            RunDoWork(wizard)
             Dim second = PdfText(Path.Combine(folder, "E2[BBBPD2222B].pdf"))
             Assert.That(second.Split(ChrW(12)).Length - 1, [Is].EqualTo(4))
             StringAssert.Contains("Employee_Serial_Number: E2", second)

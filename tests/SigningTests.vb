@@ -4,8 +4,10 @@ Imports System.IO
 Public Class SigningTests
     ''' <summary>Runs the Form 16A wizard with signing granted by this test, on a certificate file, with the PAN as password.</summary>
     Private Shared Function SignedRun(ByVal certFile As String, ByVal certPassword As String, Optional ByVal storeCertificate As String = "") As String
-        Using window = OpenMainWindow(Sub(w) w.Form16A.Dallalin_AllowSigning = True), answers As New MessageBoxAnswerer
-            Dim wizard = window.Form16A
+        Using window = OpenMainWindow(), answers As New MessageBoxAnswerer
+            Dim wizard = window.OpenForm16A()
+            wizard.Dallalin_AllowSigning = True
+            wizard.fillExistingOptions()
             Dim folder = NewFolder()
             wizard.CheckDSC.Checked = True
             wizard.ButtonNext.PerformClick()
@@ -62,7 +64,7 @@ Public Class SigningTests
     Public Sub Form16IsSignedAndOpensOnlyWithTheChosenColumn()
         Using signer As New StoreCertificate("Form16 Signer"), answers As New MessageBoxAnswerer
             Using window = OpenMainWindow()
-                Dim wizard = window.Form16
+                Dim wizard = window.OpenForm16()
                 Dim folder = NewFolder()
                 wizard.CheckDSC.Checked = True
                 wizard.ButtonNext.PerformClick()

@@ -5,14 +5,34 @@ Imports System.Reflection
 Public Module Ui
     Public ReadOnly HostFolder As String = Path.Combine(TestContext.CurrentContext.TestDirectory, "host")
 
-    ''' <summary>Creates and shows the main window as the start does, so that every control has loaded.</summary>
-    Public Function OpenMainWindow(Optional ByVal beforeShow As Action(Of Start.MainWindow) = Nothing) As Start.MainWindow
-        Dim window As New Start.MainWindow(HostFolder)
-        If beforeShow IsNot Nothing Then beforeShow(window)
+    ''' <summary>Creates and shows the main window as the start does.</summary>
+    Public Function OpenMainWindow(Optional ByVal host As String = Nothing) As Start.MainWindow
+        Dim window As New Start.MainWindow(If(host, HostFolder))
         window.Show()
         Application.DoEvents()
         Return window
     End Function
+
+    ''' <summary>Opens a job's dialog through open and, once it shows, drives its control; closes the dialog if drive left it open, and rethrows what drive threw.</summary>
+    Public Sub WhileOpen(Of T As Control)(ByVal open As Action, ByVal drive As Action(Of T))
+        Dim failure As Runtime.ExceptionServices.ExceptionDispatchInfo = Nothing
+        Using timer As New Timer With {.Interval = 50}
+            AddHandler timer.Tick, Sub()
+                                       Dim control = Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).SelectMany(Function(f) f.Controls.OfType(Of T)()).FirstOrDefault()
+                                       If control Is Nothing Then Return
+                                       timer.Stop()
+                                       Try
+                                           drive(control)
+                                       Catch ex As Exception
+                                           failure = Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(ex)
+                                       End Try
+                                       If control.FindForm() IsNot Nothing Then control.FindForm().Close()
+                                   End Sub
+            timer.Start()
+            open()
+        End Using
+        If failure IsNot Nothing Then failure.Throw()
+    End Sub
 
     ''' <summary>Runs a control's background job (its DoWork handler) on this thread and returns the event's args.</summary>
     Public Function RunDoWork(ByVal owner As Object) As ComponentModel.DoWorkEventArgs
@@ -87,4 +107,21 @@ Public Module Ui
         Directory.CreateDirectory(folder)
         Return folder
     End Function
+
+    ''' <summary>Removes what the program writes into its folder (option files and the default output folders), as on a fresh install.</summary>
+    Public Sub UseAFreshProgramFolder()
+        For Each optionsFile In {QuareVan.ModuleMain.gOptionsXMLPath, QuareVan.ModuleMain.gOptionsFilePath, CytaTra.ModuleMain.gOptionsPath, CytaTra.ModuleMain.gOptionsFilePath}
+            File.Delete(optionsFile)
+        Next
+        If Directory.Exists("C:") Then Directory.Delete("C:", True)
+    End Sub
 End Module
+
+''' <summary>The tests run in the program's folder, as the README's start command does, so that the default folders resolve there.</summary>
+<SetUpFixture>
+Public Class ProgramFolder
+    <OneTimeSetUp>
+    Public Sub UseTheProgramsFolder()
+        Environment.CurrentDirectory = TestContext.CurrentContext.TestDirectory
+    End Sub
+End Class

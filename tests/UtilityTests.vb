@@ -45,7 +45,7 @@ Public Class UtilityTests
             registration.TextBoxRID.Text = "RID-0001"
             registration.ButtonAccept.PerformClick()
             Assert.That(registration.Check_Registration("SkoryProd7"), [Is].False)
-            Assert.That(window.Form16AMail.txtNoteUnregistered.Visible, [Is].True)
+            WhileOpen(Of QuareVan.DallalinEmailControl)(AddressOf window.OpenForm16AMail, Sub(mail) Assert.That(mail.txtNoteUnregistered.Visible, [Is].True))
         End Using
     End Sub
 

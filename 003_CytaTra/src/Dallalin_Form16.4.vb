@@ -98,6 +98,7 @@ Partial Public Class Dallalin_Form16
         End Get
         Set(ByVal value As DataTable)
             gSchemaTableDeductor = value
+            If value IsNot Nothing AndAlso value.Rows.Count > 0 Then DeductorName = value.Rows(0)("NameofDeductorSellerEmployer").ToString
         End Set
     End Property
     <System.ComponentModel.Description("Sets Database Connectivity")> _
