@@ -76,6 +76,33 @@ Public Class Form16ATests
     End Sub
 
     <Test>
+    Public Sub CertificateNumbersGoOnFromTheLastRunsSerialNumber()
+        UseAFreshProgramFolder()
+        Dim names As New List(Of String)
+        Using answers As New MessageBoxAnswerer(DialogResult.No), window = OpenMainWindow()
+            For attempt = 1 To 2
+                Dim wizard = window.OpenForm16A()
+                wizard.cmbPdfname.Text = "Certificate Number"
+                wizard.txtNarrateCertNo.Text = "TDS"
+                wizard.ButtonNext.PerformClick()
+                wizard.ButtonNext.PerformClick()
+                wizard.tbDestFolder.Text = NewFolder()
+                ' Finish runs the wizard's own worker, which closes the window at the end.
+                Dim wizardWindow = wizard.FindForm()
+                wizard.ButtonNext.PerformClick()
+                Dim until = Now.AddSeconds(60)
+                Do While wizardWindow.Visible AndAlso Now < until
+                    Application.DoEvents()
+                    Threading.Thread.Sleep(20)
+                Loop
+                names.AddRange(Directory.GetFiles(wizard.tbDestFolder.Text, "TDS*.pdf", SearchOption.AllDirectories).Select(Function(f) Path.GetFileName(f)))
+            Next
+        End Using
+        UseAFreshProgramFolder()
+        Assert.That(names.Where(Function(n) n.Contains("_101_")), [Is].EqualTo({"TDS_194C - Contractors_101_1.pdf", "TDS_194C - Contractors_101_5.pdf"}))
+    End Sub
+
+    <Test>
     Public Sub OptionsChosenInTheWizardAreSavedAndReadBack()
         Using window = OpenMainWindow()
             Dim wizard = window.OpenForm16A()

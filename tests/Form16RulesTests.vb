@@ -49,4 +49,18 @@ Public Class Form16RulesTests
         End Using
         StringAssert.Contains("{F16.Employee_Serial_Number}='E2'", PdfText(pdf))
     End Sub
+    <Test>
+    Public Sub EarlierModuleSendsToTheGivenServerOverAnEncryptedLoginAndHandsBackTheLink()
+        Using server As New SmtpTestServer
+            Assert.That(GalmeLio.ModuleMain.sendSMTPMAil("accounts@company.example", "Accounts", "anil@example.com", "Anil Mehta", "Form 16", "Dear Anil", "", "127.0.0.1", server.Port.ToString()), [Is].True)
+            GalmeLio.ModuleMain.gUserName = "mailer"
+            GalmeLio.ModuleMain.gPwd = "secret"
+            Assert.That(GalmeLio.ModuleMain.SendMailOneAttachment("accounts@company.example", "Accounts", "anil@example.com", "Anil Mehta", "Form 16", "Dear Anil", "", "127.0.0.1", server.Port.ToString()), [Is].True)
+            Assert.That(server.Messages.Select(Function(m) m.Encrypted), [Is].EqualTo({False, True}))
+            Assert.That(server.Messages(1).Login, [Is].EqualTo("mailer"))
+        End Using
+        Dim link As String = ""
+        Assert.That(GalmeLio.ModuleMain.CreatemyITreturnLink("E1", "E1^", link), [Is].True)
+        StringAssert.StartsWith("http://www.efile.example/Default.aspx?RID=", link)
+    End Sub
 End Class

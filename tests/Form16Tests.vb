@@ -75,6 +75,36 @@ Public Class Form16Tests
     End Sub
 
     <Test>
+    Public Sub TurboRunRecordsEachEmployeesOwnFileWhateverTheOrderOfTheRows()
+        Dim host = NewFolder()
+        Dim data = IO.File.ReadAllText(Path.Combine(HostFolder, "form16.xml"))
+        Dim rows = Text.RegularExpressions.Regex.Matches(data, "<F16>.*?</F16>", Text.RegularExpressions.RegexOptions.Singleline).Cast(Of Text.RegularExpressions.Match).Select(Function(m) m.Value).ToList()
+        data = data.Replace(rows(0), "<!--first-->").Replace(rows(1), rows(0)).Replace("<!--first-->", rows(1))
+        IO.File.WriteAllText(Path.Combine(host, "form16.xml"), data)
+        Using window = OpenMainWindow(host), answers As New MessageBoxAnswerer
+            Dim wizard = ToSummary(window, True)
+            RunDoWork(wizard)
+            Assert.That(wizard.Dallalin_Output.Rows.Cast(Of DataRow).Select(Function(r) r("EmpNo").ToString() & " " & Path.GetFileName(r("PDFFilePath").ToString().Replace("\", "/"))),
+                        [Is].EqualTo({"E1 E1[AAAPM1111A].pdf", "E2 E2[BBBPD2222B].pdf", "E3 E3[CCCPJ3333C].pdf"}))
+        End Using
+    End Sub
+
+    <Test>
+    Public Sub StageFourWithoutSigningShowsTheUnsignedFolder()
+        Using window = OpenMainWindow(), answers As New MessageBoxAnswerer
+            Dim wizard = window.OpenForm16()
+            wizard.CheckDSC.Checked = False
+            ' Next skips to stage 5 past stage 4; Back from there shows stage 4.
+            wizard.ButtonNext.PerformClick()
+            wizard.ButtonNext.PerformClick()
+            wizard.ButtonBack.PerformClick()
+            Assert.That(wizard.GroupBox4.Visible, [Is].True)
+            Assert.That(wizard.gbUnsigned.Visible, [Is].True)
+            Assert.That(wizard.gbSigned.Visible, [Is].False)
+        End Using
+    End Sub
+
+    <Test>
     Public Sub TurboRunWithTheAnnexureAloneCutsOnePageFewer()
         Using window = OpenMainWindow(), answers As New MessageBoxAnswerer
             Dim wizard = ToSummary(window, True, False)

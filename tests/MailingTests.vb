@@ -72,13 +72,20 @@ Public Class MailingTests
                         mail.CheckBoxSMPTPServerCredentials.Checked = True
                         mail.txtUserName.Text = "mailer"
                         mail.txtPwd.Text = "secret"
+                        mail.ChkSendPassword.Checked = True
+                        mail.rbSendInSeparateMail.Checked = True
                         mail.OK_Button.PerformClick()
                     End Sub)
             End Using
-            Dim messages = server.Messages.OrderBy(Function(m) m.Data.IndexOf("E1[AAAPM1111A].pdf") < 0).ThenBy(Function(m) m.Data.IndexOf("E2[BBBPD2222B].pdf") < 0).ToList()
+            Assert.That(server.Messages.Select(Function(m) m.Encrypted).Distinct(), [Is].EqualTo({True}), "the login goes over an encrypted connection")
+            Dim passwordMails = server.Messages.Where(Function(m) m.Data.Contains("Subject: Password for Digitally Signed Document")).ToList()
+            Assert.That(passwordMails.Count, [Is].EqualTo(3))
+            Assert.That(passwordMails.Where(Function(m) m.Data.Contains("Content-Disposition: attachment")), [Is].Empty, "the password travels without the certificate")
+            StringAssert.Contains("AAAPM1111A", passwordMails(0).Data)
+            Dim messages = server.Messages.Except(passwordMails).OrderBy(Function(m) m.Data.IndexOf("E1[AAAPM1111A].pdf") < 0).ThenBy(Function(m) m.Data.IndexOf("E2[BBBPD2222B].pdf") < 0).ToList()
             Assert.That(messages.Count, [Is].EqualTo(3))
             Assert.That(messages.SelectMany(Function(m) m.Recipients).Distinct(), [Is].EqualTo({"test@company.example"}))
-            Assert.That(messages.Select(Function(m) m.Login).Distinct(), [Is].EqualTo({"mailer"}))
+            Assert.That(server.Messages.Select(Function(m) m.Login).Distinct(), [Is].EqualTo({"mailer"}))
             StringAssert.Contains("E1[AAAPM1111A].pdf", messages(0).Data)
             StringAssert.Contains("Investment_E1.txt", messages(0).Data)
             StringAssert.Contains("E2[BBBPD2222B].pdf", messages(1).Data)
@@ -87,24 +94,125 @@ Public Class MailingTests
     End Sub
 
     <Test>
-    Public Sub Form16TestMailCarriesTheFirstEmployeesCertificateToTheSendersPickupFolder()
-        Dim pickup = Path.Combine(TestContext.CurrentContext.TestDirectory, "MailPickup")
-        If Directory.Exists(pickup) Then Directory.Delete(pickup, True)
+    Public Sub Form16TestMailCarriesTheFirstEmployeesCertificateToTheGivenSmtpServer()
+        Dim eml As String
         WriteEmployeesCertificates()
-        Using answers As New MessageBoxAnswerer(DialogResult.OK), window = OpenMainWindow()
+        Using server As New SmtpTestServer, answers As New MessageBoxAnswerer(DialogResult.OK), window = OpenMainWindow()
             WhileOpen(Of CytaTra.DallalinEmailControl)(AddressOf window.OpenForm16Mail,
                 Sub(mail)
                     mail.Dallalin_AllowMailing = True
                     mail.CheckBoxSMPTPServerCredentials.Checked = False
                     mail.rbSMTP.Checked = True
+                    mail.TxtIP.Text = "127.0.0.1"
+                    mail.TxtPort.Text = server.Port.ToString()
                     mail.btnTestSendMail.PerformClick()
                 End Sub)
             Assert.That(answers.Texts, Has.Some.StartsWith("Test mail(s) was sent to test@company.example"))
+            eml = server.Messages.Single().Data
         End Using
-        Dim eml = File.ReadAllText(Directory.GetFiles(pickup, "*.eml").Single())
         StringAssert.Contains("To: ""Test Mail"" <test@company.example>", eml)
         StringAssert.Contains("E1[AAAPM1111A].pdf", eml)
         StringAssert.Contains("Dear Anil Mehta,", eml)
+    End Sub
+
+    <Test>
+    Public Sub Form16AMailingTakesEachPayeesOwnCertificateFromTheCreationLog()
+        UseAFreshProgramFolder()
+        Using answers As New MessageBoxAnswerer(DialogResult.Yes), window = OpenMainWindow()
+            Form16ATests.Run(window)
+            WhileOpen(Of QuareVan.DallalinEmailControl)(AddressOf window.OpenForm16AMail,
+                Sub(mail)
+                    ' The certificates are not at the host's paths, and a payee without one comes first.
+                    Dim details = mail.Dallalin_Details.Copy()
+                    Dim unknown = details.NewRow()
+                    unknown("PID") = 9 : unknown("Internal_Identifier") = "109" : unknown("Deductee_Name") = "Ravi Kumar"
+                    details.Rows.InsertAt(unknown, 0)
+                    mail.Dallalin_Details = details
+                    mail.Dallalin_AllowMailing = True
+                    mail.rbMSOutlook.Checked = True
+                    mail.OK_Button.PerformClick()
+                    Assert.That(mail.Dallalin_OutputTable.Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString() & " " & r("Status").ToString()), [Is].EqualTo({"101 Success", "101 Success", "102 Success", "102 Success", "103 Success"}))
+                End Sub)
+        End Using
+        Dim sent = SentMessages(_outbox)
+        Assert.That(sent.Where(Function(m) m.Contains("Dear Asha Rao,")).Select(Function(m) m.Split("|"c)(0)), [Is].EqualTo({"1_[AAAPR1234A]_101.pdf", "1_[AAAPR1234A]_101.pdf"}))
+        Assert.That(sent.Single(Function(m) m.Contains("Dear Meera Iyer,")).Split("|"c)(0), [Is].EqualTo("5_[CCCPI9012C]_103.pdf"))
+        StringAssert.Contains("Ravi Kumar -  Sending Mail Failed." & vbLf & " Error:", File.ReadAllText(Path.Combine(TestContext.CurrentContext.TestDirectory, "EmailSendLog.Log")).Replace(vbCr, ""))
+    End Sub
+
+    <Test>
+    Public Sub Form16AGoesToTheGivenSmtpServerWithThePasswordInAMailOfItsOwnOverAnEncryptedLogin()
+        Dim html = Path.Combine(NewFolder(), "body.htm")
+        File.WriteAllText(html, "<p>Certificate for <Deductee Name></p>")
+        Dim missing = Path.Combine(NewFolder(), "missing.txt")
+        UseAFreshProgramFolder()
+        Using server As New SmtpTestServer, answers As New MessageBoxAnswerer(DialogResult.Yes), window = OpenMainWindow()
+            Form16ATests.Run(window, useDefaultFolder:=True)
+            WhileOpen(Of QuareVan.DallalinEmailControl)(AddressOf window.OpenForm16AMail,
+                Sub(mail)
+                    mail.Dallalin_AllowMailing = True
+                    mail.rbSMTP.Checked = True
+                    mail.TxtIP.Text = "127.0.0.1"
+                    mail.TxtPort.Text = server.Port.ToString()
+                    mail.btnTestSendMail.PerformClick()
+                End Sub)
+            StringAssert.Contains("1_[AAAPR1234A]_101.pdf", server.Messages.Single().Data, "the test mail goes to the given server")
+            server.Messages.Clear()
+            Dim mailing = Sub(extraFile As String)
+                              WhileOpen(Of QuareVan.DallalinEmailControl)(AddressOf window.OpenForm16AMail,
+                                Sub(mail)
+                                    mail.Dallalin_AllowMailing = True
+                                    mail.CheckBoxSMPTPServerCredentials.Checked = True
+                                    mail.TxtIP.Text = "127.0.0.1"
+                                    mail.TxtPort.Text = server.Port.ToString()
+                                    mail.txtUserName.Text = "mailer"
+                                    mail.txtPwd.Text = "secret"
+                                    mail.TextFileHTML.Text = html
+                                    mail.ChkSendPassword.Checked = True
+                                    mail.rbSendInSeparateMail.Checked = True
+                                    If extraFile <> "" Then mail.ListBoxFileNames.Items.Add(extraFile)
+                                    mail.OK_Button.PerformClick()
+                                End Sub)
+                          End Sub
+            mailing("")
+            Assert.That(QuareVan.ModuleMain.gUpdateTable.Rows.Cast(Of DataRow).Select(Function(r) r("Status")).Distinct(), [Is].EqualTo({"Success"}))
+            Assert.That(server.Messages.Select(Function(m) m.Encrypted AndAlso m.Login = "mailer").Distinct(), [Is].EqualTo({True}), "the login goes over an encrypted connection")
+            Dim passwordMails = server.Messages.Where(Function(m) m.Data.Contains("Subject: Password for Digitally Signed Document")).ToList()
+            Assert.That(passwordMails.Count, [Is].EqualTo(5))
+            Assert.That(passwordMails.Where(Function(m) m.Data.Contains("Content-Disposition: attachment")), [Is].Empty, "the password travels without the certificate")
+            StringAssert.Contains("AAAPR1234A", passwordMails(0).Data)
+            StringAssert.Contains("Certificate for Asha Rao", server.Messages.Except(passwordMails).First().Data, "the HTML body is sent")
+            ' A certificate mail that fails leaves its payee failed, though the password mail went out.
+            mailing(missing)
+            Assert.That(QuareVan.ModuleMain.gUpdateTable.Rows.Cast(Of DataRow).Select(Function(r) r("Status").ToString().Split(":"c)(0)).Distinct(), [Is].EqualTo({"Failed, Error"}))
+        End Using
+    End Sub
+
+    <Test>
+    Public Sub MailOptionsKeepTheBodyAsTypedAndMakeTheConfiguredCertificateFolder()
+        Dim folder = Path.Combine(NewFolder(), "Signed")
+        UseAFreshProgramFolder()
+        Using answers As New MessageBoxAnswerer(DialogResult.Yes), window = OpenMainWindow()
+            Dim wizard = window.OpenForm16A()
+            wizard.tbDestFolder.Text = folder
+            wizard.UpdateOptions()
+            wizard.FindForm().Close()
+            WhileOpen(Of QuareVan.DallalinEmailControl)(AddressOf window.OpenForm16AMail,
+                Sub(mail)
+                    mail.TxtEmailBody.Text = "Say ""hi"" to <Deductee Name>"
+                    mail.SaveEmailOptions()
+                End Sub)
+            Assert.That(Directory.Exists(folder), [Is].True)
+            For i = 1 To 2
+                WhileOpen(Of QuareVan.DallalinEmailControl)(AddressOf window.OpenForm16AMail,
+                    Sub(mail)
+                        Assert.That(mail.TxtEmailBody.Text, [Is].EqualTo("Say ""hi"" to <Deductee Name>"))
+                        mail.SaveEmailOptions()
+                    End Sub)
+            Next
+            Assert.That(answers.Texts, [Is].Empty)
+        End Using
+        UseAFreshProgramFolder()
     End Sub
 
     <Test>

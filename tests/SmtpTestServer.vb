@@ -2,12 +2,14 @@ Imports System.IO
 Imports System.Net
 Imports System.Net.Sockets
 
-''' <summary>A small SMTP server on 127.0.0.1 for the tests: EHLO, AUTH LOGIN/PLAIN, MAIL, RCPT, DATA, QUIT.</summary>
+''' <summary>A small SMTP server on 127.0.0.1 for the tests: EHLO, STARTTLS, AUTH LOGIN/PLAIN, MAIL, RCPT, DATA, QUIT.</summary>
 Public Class SmtpTestServer
     Implements IDisposable
 
     Public Class Message
         Public Property Login As String = ""
+        ''' <summary>Whether the connection was encrypted (STARTTLS) when the message came.</summary>
+        Public Property Encrypted As Boolean
         Public Property Recipients As New List(Of String)
         Public Property Data As String = ""
     End Class
@@ -15,8 +17,20 @@ Public Class SmtpTestServer
     Public ReadOnly Messages As New List(Of Message)
     Private ReadOnly _listener As New TcpListener(IPAddress.Loopback, 0)
     Private _running As Boolean = True
+    ''' <summary>The server's own self-signed certificate, which the test's client side trusts alone.</summary>
+    Public Shared ReadOnly Certificate As System.Security.Cryptography.X509Certificates.X509Certificate2 = MakeServerCertificate()
+
+    ''' <summary>A certificate whose private key Mono keeps (a few random keys lose it on loading).</summary>
+    Private Shared Function MakeServerCertificate() As System.Security.Cryptography.X509Certificates.X509Certificate2
+        Do
+            Dim cert As New System.Security.Cryptography.X509Certificates.X509Certificate2(MakePfx("localhost", "server"), "server")
+            If cert.HasPrivateKey AndAlso cert.PrivateKey IsNot Nothing Then Return cert
+        Loop
+    End Function
 
     Public Sub New()
+        ' The senders' side trusts this server's own certificate alone.
+        ServicePointManager.ServerCertificateValidationCallback = Function(s, cert, chain, errors) cert IsNot Nothing AndAlso cert.GetCertHashString() = Certificate.GetCertHashString()
         _listener.Start()
         Dim t As New Threading.Thread(AddressOf Serve) With {.IsBackground = True}
         t.Start()
@@ -36,9 +50,13 @@ Public Class SmtpTestServer
             Catch ex As SocketException
                 Exit Do
             End Try
-            Using connection As TcpClient = client, stream As NetworkStream = client.GetStream(), reader As New StreamReader(stream), writer As New StreamWriter(stream) With {.AutoFlush = True, .NewLine = vbCrLf}
+            Using connection As TcpClient = client
+                Dim stream As Stream = client.GetStream()
+                Dim reader As New StreamReader(stream)
+                Dim writer As New StreamWriter(stream) With {.AutoFlush = True, .NewLine = vbCrLf}
                 Dim current As New Message
                 Dim login As String = ""
+                Dim encrypted As Boolean = False
                 writer.WriteLine("220 localhost test SMTP")
                 Do
                     Dim line = reader.ReadLine()
@@ -47,7 +65,16 @@ Public Class SmtpTestServer
                     Select Case verb
                         Case "EHLO"
                             writer.WriteLine("250-localhost")
+                            writer.WriteLine("250-STARTTLS")
                             writer.WriteLine("250 AUTH LOGIN PLAIN")
+                        Case "STARTTLS"
+                            writer.WriteLine("220 Ready to start TLS")
+                            Dim tls As New System.Net.Security.SslStream(stream)
+                            tls.AuthenticateAsServer(Certificate, False, System.Security.Authentication.SslProtocols.Tls Or System.Security.Authentication.SslProtocols.Tls11 Or System.Security.Authentication.SslProtocols.Tls12, False)
+                            stream = tls
+                            reader = New StreamReader(stream)
+                            writer = New StreamWriter(stream) With {.AutoFlush = True, .NewLine = vbCrLf}
+                            encrypted = True
                         Case "HELO"
                             writer.WriteLine("250 localhost")
                         Case "AUTH"
@@ -65,7 +92,7 @@ Public Class SmtpTestServer
                             End If
                             writer.WriteLine("235 2.7.0 Authentication successful")
                         Case "MAIL"
-                            current = New Message With {.Login = login}
+                            current = New Message With {.Login = login, .Encrypted = encrypted}
                             writer.WriteLine("250 OK")
                         Case "RCPT"
                             current.Recipients.Add(line.Substring(line.IndexOf(":"c) + 1).Trim(" "c, "<"c, ">"c))
@@ -97,5 +124,6 @@ Public Class SmtpTestServer
     Public Sub Dispose() Implements IDisposable.Dispose
         _running = False
         _listener.Stop()
+        ServicePointManager.ServerCertificateValidationCallback = Nothing
     End Sub
 End Class

@@ -67,7 +67,6 @@ Public Module Ui
         Implements IDisposable
         Public ReadOnly Texts As New List(Of String)
         Private ReadOnly _answer As DialogResult
-        Private ReadOnly _started As New List(Of Form)
         Private ReadOnly _timer As Threading.Timer
 
         Public Sub New(Optional ByVal answer As DialogResult = DialogResult.No)
@@ -78,13 +77,9 @@ Public Module Ui
         Private Sub AnswerOpenBoxes(ByVal state As Object)
             For Each f In Application.OpenForms.Cast(Of Form)().ToList()
                 If f.GetType().Name = "FormProcess" AndAlso f.Visible Then
+                    ' The dialog is shown again for each mailing; its Start button is enabled until it is clicked.
                     Dim start = CType(f.GetType().GetProperty("btnStart", BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(f), Button)
-                    SyncLock Texts
-                        If Not _started.Contains(f) Then
-                            _started.Add(f)
-                            f.BeginInvoke(Sub() start.PerformClick())
-                        End If
-                    End SyncLock
+                    If start.Enabled Then f.BeginInvoke(Sub() If start.Enabled Then start.PerformClick())
                 End If
                 If (f.GetType().Name.Contains("MessageBox") OrElse f.GetType().Name = "FormErrRecover") AndAlso f.Visible Then
                     Dim field = f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)

@@ -94,10 +94,10 @@ LoadCompleted:
     Public Sub GetOptions()
         Try
             Dim dtOptions As DataTable = ReadXMLToDT(gOptionsXMLPath).Tables("Options")
+            gSignedPath = dtOptions.Rows(0).Item("SignedPDFPath").ToString
             If My.Computer.FileSystem.DirectoryExists(gSignedPath) = False Then
                 My.Computer.FileSystem.CreateDirectory(gSignedPath)
             End If
-            gSignedPath = dtOptions.Rows(0).Item("SignedPDFPath").ToString
             gSign = dtOptions.Rows(0).Item("IsSign")
             gAddPwd = dtOptions.Rows(0).Item("IsAddPassword")
             gPDFName = dtOptions.Rows(0).Item("PdfName").ToString
@@ -325,13 +325,13 @@ LoadCompleted:
                 If rbSendInSeparateMail.Checked = True And ChkSendPassword.Checked = True Then
                     gBody = Replace(Replace(txtPwdBody.Text, "<Form Name>", gFormName), "<Password>", dt.Rows(i)("Deductee_PAN").ToString)
                     If rbMSOutlook.Checked = True Then
-                        isSend = sendMAPImail(TxtEmailAddress.Text, TxtEmailName.Text, TxtEmailAddress.Text, "Test Password Mail", TxtEmailSubject.Text, gBody, attachpath, txtCCAddress.Text)
+                        isSend = sendMAPImail(TxtEmailAddress.Text, TxtEmailName.Text, TxtEmailAddress.Text, "Test Password Mail", txtPwdSubject.Text, gBody, attachpath, txtCCAddress.Text)
 
                     Else
                         If CheckBoxSMPTPServerCredentials.Checked = False Then
-                            isSend = sendSMTPMAil(TxtEmailAddress.Text, TxtEmailName.Text, TxtEmailAddress.Text, "Test Password Mail", TxtEmailSubject.Text, gBody, attachpath, Trim(TxtIP.Text), Trim(TxtPort.Text), txtCCAddress.Text)
+                            isSend = sendSMTPMAil(TxtEmailAddress.Text, TxtEmailName.Text, TxtEmailAddress.Text, "Test Password Mail", txtPwdSubject.Text, gBody, attachpath, Trim(TxtIP.Text), Trim(TxtPort.Text), txtCCAddress.Text)
                         Else
-                            isSend = SendMailOneAttachment(TxtEmailAddress.Text, TxtEmailName.Text, TxtEmailAddress.Text, "Test Password Mail", TxtEmailSubject.Text, gBody, attachpath, Trim(TxtIP.Text), Trim(TxtPort.Text), txtCCAddress.Text)
+                            isSend = SendMailOneAttachment(TxtEmailAddress.Text, TxtEmailName.Text, TxtEmailAddress.Text, "Test Password Mail", txtPwdSubject.Text, gBody, attachpath, Trim(TxtIP.Text), Trim(TxtPort.Text), txtCCAddress.Text)
                         End If
                     End If
 
@@ -532,9 +532,8 @@ LoadCompleted:
         gdtEmail.Rows(0)("EmailFrom") = TxtEmailAddress.Text
         gdtEmail.Rows(0)("EmailFromName") = TxtEmailName.Text
         gdtEmail.Rows(0)("Subject") = TxtEmailSubject.Text
-        ' Double quotes are stored doubled, e.g. say "hi" becomes say ""hi"". Load reads Body back
-        ' exactly as stored.
-        gdtEmail.Rows(0)("Body") = Trim(Replace(TxtEmailBody.Text, Chr(34), Chr(34) & Chr(34)))
+        ' The body is stored as typed (trimmed), and Load reads it back exactly as stored.
+        gdtEmail.Rows(0)("Body") = Trim(TxtEmailBody.Text)
         gdtEmail.Rows(0)("BodyHtmlPath") = TextFileHTML.Text
         gdtEmail.Rows(0)("IsFromOutlook") = rbMSOutlook.Checked
         gdtEmail.Rows(0)("IsFromSmtp") = rbSMTP.Checked

@@ -69,6 +69,8 @@ Public Class Dallalin_PDFGenerator
     Dim PassStr As String
 
     Dim thrCreateForm16 As System.Threading.Thread
+    ' Closed while the confirm box of Cancel is open; the worker waits on it before each record.
+    Dim pauseCreating As New System.Threading.ManualResetEvent(True)
     Public gCrystalReportPath As String
     Dim gDTTemp As DataTable
 
@@ -278,7 +280,7 @@ Public Class Dallalin_PDFGenerator
 
         Dim sPanString As String
         If CheckBoxAddPassword.Checked = False Then sPanString = "" Else sPanString = "PAN"
-        If chkConolidate.Checked Then gIsRecordWise = False : gIsRecordWise = True
+        If chkConolidate.Checked Then gIsRecordWise = False Else gIsRecordWise = True
 
         UpdateOptions()
 
@@ -670,22 +672,22 @@ Public Class Dallalin_PDFGenerator
             If BackgroundWorker1.IsBusy Then
                 lblStatus.Text = "Canceling creating Form16 ..."
                 Application.DoEvents()
-                ' The worker is paused while the confirmation box is open and resumed on either
-                ' answer.
-                thrCreateForm16.Suspend()
+                ' The worker pauses before its next record while the confirmation box is open, and
+                ' goes on after either answer; Yes sets the cancel flag first, so it stops there.
+                pauseCreating.Reset()
                 If MsgBox("Are you sure you want to abort creating Form16A?", MsgBoxStyle.Question + MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                     ' Saved so that Resume restarts the loop at this record with the same count.
                     iStoppedAt = i
                     iReportCount = sRptCount
                     btnCancel.Text = "Resume"
-                    thrCreateForm16.Resume()
                     BackgroundWorker1.CancelAsync()
+                    pauseCreating.Set()
                     lblStatus.Text = "Creating Form16A Cancelled."
                     Application.DoEvents()
                 Else
                     lblStatus.Text = "Resume Creating Form16A ..."
                     Application.DoEvents()
-                    thrCreateForm16.Resume()
+                    pauseCreating.Set()
                     lblStatus.Text = "Creating Form16A ..."
                     Application.DoEvents()
                 End If
@@ -707,13 +709,13 @@ Public Class Dallalin_PDFGenerator
     Private Sub BackgroundWorker1_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker1.DoWork
 
         Dim dshHelper As New DataSetHelper
-        ' Turned off so this worker thread can set control properties directly throughout the
-        ' method.
+        ' This worker thread sets control properties through Invoke, on the thread that owns them; it
+        ' only reads the wizard's settings, which cannot change while it runs.
         Control.CheckForIllegalCrossThreadCalls = False
 
         Try
             gIsRecordWise = chkRecord.Checked
-            lblStatus.Text = ""
+            Me.Invoke(Sub() lblStatus.Text = "")
             Dim sTempReportPath As String = IO.Path.GetTempPath() & "TempF16AReport.rpt"
 
             sText = "Dallalin Digital Certificate Generator"
@@ -721,24 +723,23 @@ Public Class Dallalin_PDFGenerator
             sText += vbCrLf & "Pan" + vbTab + "Name" + vbTab + "Date & Time"
             sText += vbCrLf & "------------------------------------------------------------------------"
             Log_Entry(sText)
-            ' The worker thread is captured so the Cancel button can suspend and resume it while
-            ' asking for confirmation.
+            ' The worker thread is kept; the Cancel button pauses the worker through pauseCreating.
             thrCreateForm16 = System.Threading.Thread.CurrentThread
 
-            dgvProcess.Rows(2).Cells(1).Value = Format(Date.Now, "hh:mm:ss tt")
+            Me.Invoke(Sub() dgvProcess.Rows(2).Cells(1).Value = Format(Date.Now, "hh:mm:ss tt"))
             ' Setting Maximum to 0 first also forces Value down to 0, resetting the bar before the
             ' new count is applied.
-            ProgressBar1.Maximum = 0
-            ProgressBar1.Maximum = gSelectedRecs.Rows.Count
-            ProgressBar1.Minimum = 0
+            Me.Invoke(Sub() ProgressBar1.Maximum = 0)
+            Me.Invoke(Sub() ProgressBar1.Maximum = gSelectedRecs.Rows.Count)
+            Me.Invoke(Sub() ProgressBar1.Minimum = 0)
             sRptCount = 0
 
             StartTime = Now
 
-            lblStatus.Text = "Applying settings ..."
+            Me.Invoke(Sub() lblStatus.Text = "Applying settings ...")
             Application.DoEvents()
             GetOptions()
-            lblStatus.Text = "Getting certificate details ..."
+            Me.Invoke(Sub() lblStatus.Text = "Getting certificate details ...")
             Application.DoEvents()
 
             If gSign Then
@@ -750,25 +751,25 @@ Public Class Dallalin_PDFGenerator
                 End If
             End If
 
-            lblStatus.Text = "Checking disk space ..."
+            Me.Invoke(Sub() lblStatus.Text = "Checking disk space ...")
             Application.DoEvents()
 
             CreateUpdateTable()
 
-            ProgressBar1.Maximum = 0
-            ProgressBar1.Maximum = gSelectedRecs.Rows.Count
-            ProgressBar1.Minimum = 0
+            Me.Invoke(Sub() ProgressBar1.Maximum = 0)
+            Me.Invoke(Sub() ProgressBar1.Maximum = gSelectedRecs.Rows.Count)
+            Me.Invoke(Sub() ProgressBar1.Minimum = 0)
             ' Any non-empty gPwd is replaced by the literal "PAN".
             If (gPwd <> "") Then gPwd = "PAN"
 
-            lblStatus.Text = "Please wait starting ..."
-            Me.Text = "Please wait starting ..."
-            dgvProcess.Rows(0).Cells(1).Value = ""
-            dgvProcess.Rows(1).Cells(1).Value = ""
+            Me.Invoke(Sub() lblStatus.Text = "Please wait starting ...")
+            Me.Invoke(Sub() Me.Text = "Please wait starting ...")
+            Me.Invoke(Sub() dgvProcess.Rows(0).Cells(1).Value = "")
+            Me.Invoke(Sub() dgvProcess.Rows(1).Cells(1).Value = "")
             Application.DoEvents()
 
 
-            lblStatus.Text = "Loading Certificate ..."
+            Me.Invoke(Sub() lblStatus.Text = "Loading Certificate ...")
             If Not File.Exists(gCrystalReportPath) Then
                 Log_Entry("Unable to create certificate. Missing Dallalin Encrypted File.")
                 Exit Sub
@@ -827,8 +828,9 @@ Public Class Dallalin_PDFGenerator
 
                 sCertNoWithoutPrefix = IIf(Trim(gSelectedRecs.Rows(i).Item("Internal_Identifier").ToString) = "", "", "/" & gSelectedRecs.Rows(i).Item("Internal_Identifier").ToString)
                 ' Incremented for every record, including ones that already carry a certificate
-                ' number or later fail.
+                ' number or later fail, and kept in the options, which UpdateOptions saves.
                 gLastSNo = gLastSNo + 1
+                gOptionsDT.Rows(0).Item("LastSNo") = gLastSNo
 
 
                 'start (for orignal cert)
@@ -900,6 +902,7 @@ Public Class Dallalin_PDFGenerator
 
                 Ofile = gSignedPath & "\" & gSelectedRecs.Rows(i).Item("TDS_Section").ToString & "\" & lPdfFileName
 
+                pauseCreating.WaitOne()
                 If (BackgroundWorker1.CancellationPending) Then
                     e.Cancel = True
                     Exit Sub
@@ -926,7 +929,7 @@ Public Class Dallalin_PDFGenerator
                         If gSign = True Then
                             If gAddPwd Then PassStr = gSelectedRecs.Rows(i).Item("Deductee_PAN").ToString Else PassStr = ""
 
-                            lblStatus.Text = "Signing Certificate ..."
+                            Me.Invoke(Sub() lblStatus.Text = "Signing Certificate ...")
                             Application.DoEvents()
 
                             ' Placeholder or blank PANs give no password, matching the note shown
@@ -958,25 +961,25 @@ Public Class Dallalin_PDFGenerator
                 ' The estimate uses only the last record's time, in whole seconds. At 2 s with 100
                 ' rows and sRptCount 40, time left is (100 - 1 - 40) * 2 = 118 s.
                 TimeTakenPerPdf = DateDiff(DateInterval.Second, StartedAt, Now)
-                ProgressBar1.Value += 1
-                dgvProcess.Rows(0).Cells(1).Value = sRptCount
-                Me.Text = CStr(sRptCount) + "/" + CStr(gSelectedRecs.Rows.Count - 1)
-                dgvProcess.Rows(1).Cells(1).Value = gSelectedRecs.Rows.Count
+                Me.Invoke(Sub() ProgressBar1.Value += 1)
+                Me.Invoke(Sub() dgvProcess.Rows(0).Cells(1).Value = sRptCount)
+                Me.Invoke(Sub() Me.Text = CStr(sRptCount) + "/" + CStr(gSelectedRecs.Rows.Count))
+                Me.Invoke(Sub() dgvProcess.Rows(1).Cells(1).Value = gSelectedRecs.Rows.Count)
                 Application.DoEvents()
 
                 ' Records taking under a second leave the previous estimate in place.
-                If TimeTakenPerPdf > 0 Then dgvProcess.Rows(3).Cells(1).Value = SecondsToText((gSelectedRecs.Rows.Count - 1 - sRptCount) * TimeTakenPerPdf)
+                If TimeTakenPerPdf > 0 Then Me.Invoke(Sub() dgvProcess.Rows(3).Cells(1).Value = SecondsToText((gSelectedRecs.Rows.Count - 1 - sRptCount) * TimeTakenPerPdf))
                 ' Both branches give the same end time; AddMinutes receives fractional minutes.
                 If (gSelectedRecs.Rows.Count - 1 - sRptCount) * TimeTakenPerPdf > 60 Then
-                    dgvProcess.Rows(4).Cells(1).Value = Format((Now).AddMinutes((gSelectedRecs.Rows.Count - 1 - sRptCount) * TimeTakenPerPdf / 60), "hh:mm:ss tt")
+                    Me.Invoke(Sub() dgvProcess.Rows(4).Cells(1).Value = Format((Now).AddMinutes((gSelectedRecs.Rows.Count - 1 - sRptCount) * TimeTakenPerPdf / 60), "hh:mm:ss tt"))
                 Else
-                    dgvProcess.Rows(4).Cells(1).Value = Format((Now).AddSeconds((gSelectedRecs.Rows.Count - 1 - sRptCount) * TimeTakenPerPdf), "hh:mm:ss tt")
+                    Me.Invoke(Sub() dgvProcess.Rows(4).Cells(1).Value = Format((Now).AddSeconds((gSelectedRecs.Rows.Count - 1 - sRptCount) * TimeTakenPerPdf), "hh:mm:ss tt"))
                 End If
 
 
-                dgvProcess.Rows(5).Cells(1).Value = SecondsToText(DateDiff(DateInterval.Second, StartTime, Now))
+                Me.Invoke(Sub() dgvProcess.Rows(5).Cells(1).Value = SecondsToText(DateDiff(DateInterval.Second, StartTime, Now)))
 
-                lblStatus.Text = "Certificate Created"
+                Me.Invoke(Sub() lblStatus.Text = "Certificate Created")
                 Application.DoEvents()
 
                 If BackgroundWorker1.CancellationPending Then
@@ -1028,8 +1031,11 @@ Skip:
 
     Private Sub BackgroundWorker1_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BackgroundWorker1.RunWorkerCompleted
 
-        ' Also runs after a cancel, so the same "Finished" message is shown then.
+        ' Saves the last serial number used, also after a cancel.
+        UpdateOptions()
         report.Close()
+        ' After a cancel the wizard stays open, so that Resume can go on from the stopped record.
+        If e.Cancelled And btnCancel.Text = "Resume" Then Exit Sub
         Dim ans As MsgBoxResult = MsgBox("Finished Creating Form16A. Time taken " & SecondsToText(DateDiff(DateInterval.Second, StartedAtFirst, Now)) & ". Do you wish to open the folder containing the TDS Certificates.", MsgBoxStyle.YesNo Or MsgBoxStyle.Information)
         ProgressBar1.Visible = False
         Me.ParentForm.Close()
@@ -1093,7 +1099,7 @@ Skip:
             dTab.Rows(0).Item("IsRecordwise") = chkRecord.Checked
             dTab.Rows(0).Item("ShowSignAllPages") = chkShowonAllPages.Checked
             dTab.Rows(0).Item("PrintDSC") = chkPrintDSC.Checked
-            ' LastSNo is carried over from the options already loaded, not from gLastSNo.
+            ' LastSNo is carried over from the options already loaded, where a run keeps the last one used.
             If gOptionsDT.Rows.Count > 0 Then dTab.Rows(0).Item("LastSNo") = gOptionsDT.Rows(0).Item("LastSNo").ToString Else dTab.Rows(0).Item("LastSNo") = 0
             ' The file is deleted and rewritten, then read back so gOptionsDT matches what is on
             ' disk.

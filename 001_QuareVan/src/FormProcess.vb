@@ -17,6 +17,8 @@ Public Class FormProcess
         End If
     End Sub
     Dim thrCreateForm16 As Thread
+    ' Closed while the confirm box of Cancel is open; the worker waits on it before each payee.
+    Dim pauseSending As New ManualResetEvent(True)
     ' The e-mail control that opened this dialog, with the user's mailing settings.
     Friend obj As New DallalinEmailControl
 
@@ -24,18 +26,18 @@ Public Class FormProcess
         If BackgroundWorker1.IsBusy = True Then
             lblStatus.Text = "Canceling Sending ..."
             Application.DoEvents()
-            ' Sending is paused while the confirm box is open. Both branches resume the thread, so
-            ' the worker can reach its next CancellationPending check.
-            thrCreateForm16.Suspend()
+            ' Sending pauses before the next payee while the confirm box is open. Both branches
+            ' open the gate again; Yes sets the cancel flag first, so the worker stops there.
+            pauseSending.Reset()
             If MsgBox("Are you sure you want to abort sending mail(s)?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question) = MsgBoxResult.Yes Then
-                thrCreateForm16.Resume()
+                BackgroundWorker1.CancelAsync()
                 Application.DoEvents()
 
-                BackgroundWorker1.CancelAsync()
+                pauseSending.Set()
             Else
                 lblStatus.Text = "Resume Sending ..."
                 Application.DoEvents()
-                thrCreateForm16.Resume()
+                pauseSending.Set()
                 lblStatus.Text = "Sending ..."
                 Application.DoEvents()
             End If
@@ -49,10 +51,10 @@ Public Class FormProcess
     Dim gSMTPPort As String = ""
     Dim gIsSMTPCred As Boolean = False
     Private Sub BackgroundWorker1_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker1.DoWork
-        ' Kept so the Cancel button can pause and resume this thread.
+        ' The worker's thread; the Cancel button pauses the loop through pauseSending.
         thrCreateForm16 = Threading.Thread.CurrentThread
-        ' The loop sets ProgressBar1 and lblStatus directly from the worker thread. This stops
-        ' Windows Forms from raising on those calls.
+        ' The loop sets ProgressBar1 and lblStatus through Invoke, and reads the e-mail control's
+        ' settings, which do not change while it runs.
         Control.CheckForIllegalCrossThreadCalls = False
         Dim dtDeductee As New DataTable
         Dim ctr As Int32
@@ -62,17 +64,18 @@ Public Class FormProcess
         Dim sc As DallalinEmailControl
         Dim sToAddress As String = ""
         sc = obj
-        Body = gBody
         If gDeducteeDetails Is Nothing Then Exit Sub
         dtDeductee = gDeducteeDetails
         Dim dtFilter As DataTable
         CreateUpdateTable()
         ' With no usable options, no mail is attempted.
         If Email_Options() = False Then Exit Sub
+        Body = gBody
         Dim dtr() As DataRow
         ' Used only when a payee's own PDF path no longer exists.
         dtPDF = ReadXMLToDT(My.Application.Info.DirectoryPath & "\F16ACreationLog.xml").Tables("F16ACreationLog")
         For ctr = 0 To dtDeductee.Rows.Count - 1
+            pauseSending.WaitOne()
             If BackgroundWorker1.CancellationPending Then
                 e.Cancel = True
                 Exit Sub
@@ -84,12 +87,11 @@ Public Class FormProcess
                         If dtPDF.Rows.Count > 0 Then
                             ' A first column named PID is matched as an unquoted number (PID=12);
                             ' any other column is matched as quoted text
-                            ' (Internal_Identifier='A1'). Either way the creation log row at
-                            ' position ctr is taken as the one for this payee.
+                            ' (Internal_Identifier='A1'). Either way the value is this payee's own.
                             If dtPDF.Columns(0).ColumnName.ToString = "PID" Then
-                                strFilter = dtPDF.Columns(0).ColumnName.ToString & "=" & dtPDF.Rows(ctr).Item(0) & ""
+                                strFilter = dtPDF.Columns(0).ColumnName.ToString & "=" & dtDeductee.Rows(ctr).Item(dtPDF.Columns(0).ColumnName) & ""
                             Else
-                                strFilter = dtPDF.Columns(0).ColumnName.ToString & "='" & dtPDF.Rows(ctr).Item(0) & "'"
+                                strFilter = dtPDF.Columns(0).ColumnName.ToString & "='" & dtDeductee.Rows(ctr).Item(dtPDF.Columns(0).ColumnName) & "'"
                             End If
                             dtr = dtPDF.Select(strFilter)
                             ' The path is read from the fourth column of the first match. If
@@ -116,14 +118,14 @@ Public Class FormProcess
 
                     If gHTMLPath <> "" Then
                         If File.Exists(gHTMLPath) Then
-                            gBody = My.Computer.FileSystem.ReadAllText(gHTMLPath)
+                            Body = My.Computer.FileSystem.ReadAllText(gHTMLPath)
                         Else
                             MsgBox("HTML file not found", MsgBoxStyle.Critical)
                             Exit Sub
                         End If
                     End If
-                    ' The name is filled in from the Body copy taken before the loop, so one
-                    ' payee's name never carries into the next mail.
+                    ' The name is filled in from the Body copy (the options' body or the HTML file),
+                    ' so one payee's name never carries into the next mail.
                     gBody = Replace(Trim(Body), "<Deductee Name>", dtDeductee.Rows(ctr).Item("Deductee_Name").ToString)
                     If sc.rbSendWithInMail.Checked = True And sc.ChkSendPassword.Checked = True Then
                         gBody = gBody & Replace(Replace(sc.txtPwdBody.Text, "<Form Name>", gFormName), "<Password>", dtDeductee.Rows(ctr).Item("Deductee_PAN").ToString)
@@ -153,22 +155,24 @@ Public Class FormProcess
                             resultMail = SendMailOneAttachment(gFromEmailAddress, gFromEmailName, sToAddress, dtDeductee.Rows(ctr).Item("Deductee_Name").ToString, sc.TxtEmailSubject.Text, gBody, pFilePath, Trim(sc.TxtIP.Text), Trim(sc.TxtPort.Text), sc.txtCCAddress.Text)
                         End If
                     End If
+                    ' The password mail carries no attachment, and the payee counts as sent only when
+                    ' both mails went out.
                     If sc.rbSendInSeparateMail.Checked = True And sc.ChkSendPassword.Checked = True Then
                         gBody = Replace(Replace(sc.txtPwdBody.Text, "<Form Name>", gFormName), "<Password>", dtDeductee.Rows(ctr).Item("Deductee_PAN").ToString)
                         If sc.rbMSOutlook.Checked Then
-                            resultMail = sendMAPImail(gFromEmailAddress, gFromEmailName, sToAddress, dtDeductee.Rows(ctr).Item("Deductee_Name").ToString, sc.TxtEmailSubject.Text, gBody, pFilePath, sc.txtCCAddress.Text)
+                            resultMail = sendMAPImail(gFromEmailAddress, gFromEmailName, sToAddress, dtDeductee.Rows(ctr).Item("Deductee_Name").ToString, sc.txtPwdSubject.Text, gBody, "", sc.txtCCAddress.Text) And resultMail
                         Else
                             If sc.CheckBoxSMPTPServerCredentials.Checked = False Then
-                                resultMail = sendSMTPMAil(gFromEmailAddress, gFromEmailName, sToAddress, dtDeductee.Rows(ctr).Item("Deductee_Name").ToString, sc.TxtEmailSubject.Text, gBody, pFilePath, Trim(sc.TxtIP.Text), Trim(sc.TxtPort.Text), sc.txtCCAddress.Text)
+                                resultMail = sendSMTPMAil(gFromEmailAddress, gFromEmailName, sToAddress, dtDeductee.Rows(ctr).Item("Deductee_Name").ToString, sc.txtPwdSubject.Text, gBody, "", Trim(sc.TxtIP.Text), Trim(sc.TxtPort.Text), sc.txtCCAddress.Text) And resultMail
                             Else
-                                resultMail = SendMailOneAttachment(gFromEmailAddress, gFromEmailName, sToAddress, dtDeductee.Rows(ctr).Item("Deductee_Name").ToString, sc.TxtEmailSubject.Text, gBody, pFilePath, Trim(sc.TxtIP.Text), Trim(sc.TxtPort.Text), sc.txtCCAddress.Text)
+                                resultMail = SendMailOneAttachment(gFromEmailAddress, gFromEmailName, sToAddress, dtDeductee.Rows(ctr).Item("Deductee_Name").ToString, sc.txtPwdSubject.Text, gBody, "", Trim(sc.TxtIP.Text), Trim(sc.TxtPort.Text), sc.txtCCAddress.Text) And resultMail
                             End If
                         End If
                     End If
-                    gUpdateTable.Rows.Add()
-                    gUpdateTable.Rows(ctr).Item(0) = IIf(gIsRecordWise, dtDeductee.Rows(ctr).Item("PID").ToString, dtDeductee.Rows(ctr).Item("Internal_Identifier").ToString)
-                    gUpdateTable.Rows(ctr).Item(1) = Now
-                    gUpdateTable.Rows(ctr).Item(2) = IIf(resultMail, "Success", "Failed, Error:" & gErrMail)
+                    Dim updRow As DataRow = gUpdateTable.Rows.Add()
+                    updRow.Item(0) = IIf(gIsRecordWise, dtDeductee.Rows(ctr).Item("PID").ToString, dtDeductee.Rows(ctr).Item("Internal_Identifier").ToString)
+                    updRow.Item(1) = Now
+                    updRow.Item(2) = IIf(resultMail, "Success", "Failed, Error:" & gErrMail)
                     If resultMail = False Then
                         File.AppendAllText(My.Computer.FileSystem.GetParentPath(gOptionsFilePath) & "\EmailSendLog.Log", "Mail was not sent to " & dtDeductee.Rows(ctr).Item("Deductee_Name").ToString & "[" & dtDeductee.Rows(ctr).Item("Email").ToString & "] on " & Date.Now & IIf(gErrMail <> "", vbNewLine & " Error:" & gErrMail, "") & vbNewLine)
                     Else
@@ -178,8 +182,10 @@ Public Class FormProcess
                     gErrMail = ""
                     ' Value is zero-based and the label adds one. For example, the third of 10
                     ' payees shows Value 2 and "Sent 3/10".
-                    ProgressBar1.Value = ctr
-                    lblStatus.Text = "Sent " & ProgressBar1.Value + 1 & "/" & dtDeductee.Rows.Count
+                    Me.Invoke(Sub()
+                                  ProgressBar1.Value = ctr
+                                  lblStatus.Text = "Sent " & ProgressBar1.Value + 1 & "/" & dtDeductee.Rows.Count
+                              End Sub)
                     ' Checked again after each payee so a cancel takes effect before the next
                     ' mail.
                     If BackgroundWorker1.CancellationPending Then
@@ -189,7 +195,7 @@ Public Class FormProcess
                         Application.DoEvents()
                     End If
                 Catch ex As Exception
-                    File.AppendAllText(My.Computer.FileSystem.GetParentPath(gOptionsFilePath) & "\EmailSendLog.Log", dtDeductee.Rows(ctr).Item("Deductee_Name").ToString & " -  Sending Mail Failed." & IIf(gErrMail <> "", vbNewLine & " Error:" & gErrMail, "") & vbNewLine)
+                    File.AppendAllText(My.Computer.FileSystem.GetParentPath(gOptionsFilePath) & "\EmailSendLog.Log", dtDeductee.Rows(ctr).Item("Deductee_Name").ToString & " -  Sending Mail Failed." & vbNewLine & " Error:" & IIf(gErrMail <> "", gErrMail, ex.Message) & vbNewLine)
                     gErrMail = ""
                 End Try
             End If
@@ -250,10 +256,10 @@ Public Class FormProcess
 
     Private dtPDF As New DataTable
     ''' <summary>
-    ''' Runs after completion, cancel or an early exit, and always closes the form.
+    ''' Runs after completion, cancel, an error or an early exit, says which, and always closes the form.
     ''' </summary>
     Private Sub BackgroundWorker1_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BackgroundWorker1.RunWorkerCompleted
-        MsgBox("Sending mails was completed. Please see log " & My.Computer.FileSystem.GetParentPath(gOptionsFilePath) & "\EmailSendLog.Log for all mails.", MsgBoxStyle.Information)
+        MsgBox(If(e.Error IsNot Nothing, "Sending mails failed. Error: " & e.Error.Message & ". ", If(e.Cancelled, "Sending mails was cancelled. ", "Sending mails was completed. ")) & "Please see log " & My.Computer.FileSystem.GetParentPath(gOptionsFilePath) & "\EmailSendLog.Log for all mails.", MsgBoxStyle.Information)
         btnStart.Enabled = True
         Application.DoEvents()
         Me.Close()

@@ -429,20 +429,23 @@ Module ModuleMain
                     myMailMessage.Attachments.Add(MyAttach)
                 End If
             Next
-            ' With this delivery method the message is written to the pickup folder that the
-            ' SmtpPickupDirectory setting names, not handed to the SMTP host directly.
-            MySmtp.DeliveryMethod = SmtpDeliveryMethod.SpecifiedPickupDirectory
-            MySmtp.PickupDirectoryLocation = IO.Directory.CreateDirectory(IO.Path.Combine(My.Application.Info.DirectoryPath, System.Configuration.ConfigurationManager.AppSettings("SmtpPickupDirectory"))).FullName
+            ' The message is handed to the given SMTP host, on the given port when there is one.
+            MySmtp.DeliveryMethod = SmtpDeliveryMethod.Network
+            If SMTPServerPort <> "" Then MySmtp.Port = SMTPServerPort
             MySmtp.Send(myMailMessage)
             Return True
         Catch
             Dim sEr As String
-            ' In this sender the error text is kept locally and gErrMail is not updated.
+            ' The error text is also left in gErrMail, as the other senders do.
             sEr = Err.Description
+            gErrMail = sEr
             If InStr(sEr, "80080005") > 0 Then
                 FormErrRecover.ShowDialog()
             End If
             Return False
+        Finally
+            ' Releases the attached files.
+            If myMailMessage IsNot Nothing Then myMailMessage.Dispose()
         End Try
     End Function
     ''' <summary>
@@ -478,6 +481,8 @@ Module ModuleMain
             ' method returns False.
             sc.Port = SMTPServerPort
             sc.Credentials = basicAuth
+            ' The login goes over an encrypted (STARTTLS) connection only.
+            sc.EnableSsl = True
             sc.Send(msg)
             Return True
         Catch
@@ -486,6 +491,9 @@ Module ModuleMain
                 FormErrRecover.ShowDialog()
             End If
             Return False
+        Finally
+            ' Releases the attached files.
+            msg.Dispose()
         End Try
     End Function
 End Module

@@ -252,7 +252,7 @@ Module ModuleMain
             If Val(gLogoHeight) = 1210 Then
                 ReportBlobFieldObj = report.ReportDefinition.Sections(1).ReportObjects("Logo1")
                 ReportBlobFieldObj.Width = CInt(Val(gLogoWidth))
-                ReportBlobFieldObj.Height = CInt(Val(gLogoWidth))
+                ReportBlobFieldObj.Height = CInt(Val(gLogoHeight))
                 ReportBlobFieldObj.Top = 444
                 ReportBlobFieldObj.Left = 145
             End If
@@ -398,9 +398,10 @@ Module ModuleMain
 
     ''' <summary>
     ''' Builds a Base64 query for the e-filing link from sMTRPart, gDeductorString, AYear and a
-    ''' closing ^. Returns True when no exception occurs, and False after showing the error.
+    ''' closing ^, and hands the link back in sLink. Returns True when no exception occurs, and False
+    ''' after showing the error.
     ''' </summary>
-    Function CreatemyITreturnLink(ByVal EmpCode As String, ByVal sMTRPart As String) As Boolean
+    Function CreatemyITreturnLink(ByVal EmpCode As String, ByVal sMTRPart As String, Optional ByRef sLink As String = "") As Boolean
         Dim kEncoding As Text.Encoding = Encoding.ASCII
         Dim iTmpCol As Integer = 0
         Dim myToken As String = ""
@@ -419,6 +420,7 @@ Module ModuleMain
             sMTRData = "?RID=" & Trim(gTAN) & "&Input=" & System.Convert.ToBase64String(NewData)
 
             sMTRLink = "http://www.efile.example/Default.aspx" & sMTRData
+            sLink = sMTRLink
 
             CreatemyITreturnLink = True
         Catch ex As Exception
@@ -1141,11 +1143,12 @@ Module ModuleMain
                 BodyLen = omsg.HTMLBody.Length
             End If
             oAttachs = omsg.Attachments
-            ' Paths are split on commas, so a path containing a comma cannot be attached. An empty
-            ' AttachmentFile still yields one empty path, and adding it throws.
+            ' Paths are split on commas, so a path containing a comma cannot be attached. Empty
+            ' paths, such as from an empty AttachmentFile, are skipped.
             Attachments = Split(AttachmentFile, ",")
             For attachno = 0 To Attachments.Length - 1
                 SplitAttachment = Attachments(attachno)
+                If SplitAttachment = "" Then Continue For
 
                 ' Places each attachment after the last body character and uses the form name as
                 ' its display name.
@@ -1214,25 +1217,30 @@ Module ModuleMain
             Attachments = Split(AttachmentFile, ",")
             For attachno = 0 To Attachments.Length - 1
                 SplitAttachment = Attachments(attachno)
+                If SplitAttachment = "" Then Continue For
 
                 mailAttachment = New Net.Mail.Attachment(SplitAttachment)
                 mMsg.Attachments.Add(mailAttachment)
             Next attachno
 
-            ' With this delivery method the message is written to the local IIS pickup directory,
-            ' so the server name given to the client does not carry the delivery.
-            smtpServer.DeliveryMethod = SmtpDeliveryMethod.PickupDirectoryFromIis
+            ' The message is handed to the given SMTP host, on the given port when there is one.
+            smtpServer.DeliveryMethod = SmtpDeliveryMethod.Network
+            If SMTPServerPort <> "" Then smtpServer.Port = SMTPServerPort
             smtpServer.Send(mMsg)
 
             Return True
 
         Catch ex As Exception
-            ' The error text stays local here; unlike the other senders, gErrMail is not updated.
+            ' The error text is also left in gErrMail, as the other senders do.
             con_ErrorSending = Err.Description
+            gErrMail = con_ErrorSending
             If InStr(con_ErrorSending, "80080005") > 0 Then
                 FormErrRecover.ShowDialog()
             End If
             Return False
+        Finally
+            ' Releases the attached files.
+            If mMsg IsNot Nothing Then mMsg.Dispose()
 
         End Try
 
@@ -1267,6 +1275,7 @@ Module ModuleMain
             Attachments = Split(AttachmentFile, ",")
             For attachno = 0 To Attachments.Length - 1
                 SplitAttachment = Attachments(attachno)
+                If SplitAttachment = "" Then Continue For
 
                 mailAttachment = New Net.Mail.Attachment(SplitAttachment)
                 mMailMsg.Attachments.Add(mailAttachment)
@@ -1277,6 +1286,8 @@ Module ModuleMain
             ' the function returns False.
             mSmtpClient.Port = SMTPServerPort
             mSmtpClient.Credentials = mUserIDPwd
+            ' The login goes over an encrypted (STARTTLS) connection only.
+            mSmtpClient.EnableSsl = True
             mSmtpClient.Send(mMailMsg)
 
             Return True
@@ -1287,6 +1298,9 @@ Module ModuleMain
                 FormErrRecover.ShowDialog()
             End If
             Return False
+        Finally
+            ' Releases the attached files.
+            mMailMsg.Dispose()
         End Try
 
     End Function

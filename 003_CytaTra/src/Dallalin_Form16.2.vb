@@ -93,18 +93,19 @@ Partial Public Class Dallalin_Form16
         If BackgroundWorker1.IsBusy Then
             lblStatus.Text = "Canceling creating Form16 ..."
             Application.DoEvents()
-            ' The thread is paused while the confirmation box is open and resumed on both answers.
-            thrCreateForm16.Suspend()
+            ' The worker pauses before its next record or batch while the confirmation box is open,
+            ' and goes on after both answers.
+            pauseCreating.Reset()
             If MsgBox("Are you sure you want to abort creating Form16?", MsgBoxStyle.Question + MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
-                ' Resumed before CancelAsync, because a suspended thread cannot reach any check of
-                ' the cancellation flag.
-                thrCreateForm16.Resume()
-                Application.DoEvents()
+                ' The cancel flag is set before the gate opens, so the waiting worker stops at
+                ' its check of the flag.
                 BackgroundWorker1.CancelAsync()
+                Application.DoEvents()
+                pauseCreating.Set()
             Else
                 lblStatus.Text = "Resume creating Form16 ..."
                 Application.DoEvents()
-                thrCreateForm16.Resume()
+                pauseCreating.Set()
                 lblStatus.Text = "creating Form16 ..."
                 Application.DoEvents()
                 Exit Sub
@@ -229,7 +230,7 @@ Partial Public Class Dallalin_Form16
             Case Is = 4
                 GroupBox4.Visible = True : SizeGroup(GroupBox4)
                 If CheckDSC.Checked = False Then
-                    gbSigned.Visible = False : gbSigned.Visible = True
+                    gbSigned.Visible = False : gbUnsigned.Visible = True
                 Else : gbSigned.Visible = True : gbUnsigned.Visible = True
                 End If
                 ' Without signing, Back lowers the stage by one more, so stage 3 (GroupBox3) is

@@ -96,21 +96,21 @@ Partial Public Class Dallalin_Form16
 
         ' The dgvProcess rows hold, in order: created count, total, start time, remaining time,
         ' expected finish time and elapsed time.
-        dgvProcess.Rows(2).Cells(1).Value = Format(DateTime.Now, "hh:mm:ss tt")
+        Me.Invoke(Sub() dgvProcess.Rows(2).Cells(1).Value = Format(DateTime.Now, "hh:mm:ss tt"))
 
         ' Turbo mode counts rows of the F16 table and normal mode counts the selected records, so
         ' the maximum matches the loop that will run.
-        ProgressBar1.Maximum = 0
+        Me.Invoke(Sub() ProgressBar1.Maximum = 0)
         If chkTurbo.Checked Then
-            ProgressBar1.Maximum = gDS_Data.Tables("F16").Rows.Count
+            Me.Invoke(Sub() ProgressBar1.Maximum = gDS_Data.Tables("F16").Rows.Count)
         Else
-            ProgressBar1.Maximum = gSelectedRecs.Rows.Count
+            Me.Invoke(Sub() ProgressBar1.Maximum = gSelectedRecs.Rows.Count)
         End If
-        ProgressBar1.Minimum = 0
+        Me.Invoke(Sub() ProgressBar1.Minimum = 0)
 
         sRptCount = 0
         dtStartTime = Now
-        lblStatus.Text = "Applying settings ..."
+        Me.Invoke(Sub() lblStatus.Text = "Applying settings ...")
         Application.DoEvents()
         If GetOptions() = False Then
             MsgBox("Unable to apply options. System will exit creating form16.", MsgBoxStyle.Critical)
@@ -124,7 +124,7 @@ Partial Public Class Dallalin_Form16
             End If
         End If
 
-        lblStatus.Text = "Getting certificate details ..."
+        Me.Invoke(Sub() lblStatus.Text = "Getting certificate details ...")
         Application.DoEvents()
         ' A missing certificate throws instead of cancelling. The exception ends DoWork and
         ' reaches RunWorkerCompleted through e.Error.
@@ -136,17 +136,17 @@ Partial Public Class Dallalin_Form16
             End If
         End If
 
-        lblStatus.Text = "Checking disk space ..."
+        Me.Invoke(Sub() lblStatus.Text = "Checking disk space ...")
         Application.DoEvents()
 
-        lblStatus.Text = "Please wait starting ..."
-        Me.Text = "Please wait starting ..."
-        dgvProcess.Rows(0).Cells(1).Value = ""   'No of F16CAA created
-        dgvProcess.Rows(1).Cells(1).Value = ""   'Total F16CAA
+        Me.Invoke(Sub() lblStatus.Text = "Please wait starting ...")
+        Me.Invoke(Sub() Me.Text = "Please wait starting ...")
+        Me.Invoke(Sub() dgvProcess.Rows(0).Cells(1).Value = "")   'No of F16CAA created
+        Me.Invoke(Sub() dgvProcess.Rows(1).Cells(1).Value = "")   'Total F16CAA
         Application.DoEvents()
         dtEndTime = Now
         '2. Load Template in temp folder
-        lblStatus.Text = "Loading Form16 ..."
+        Me.Invoke(Sub() lblStatus.Text = "Loading Form16 ...")
         Try
             report = New CrystalDecisions.CrystalReports.Engine.ReportDocument
             ' The template is kept encrypted and is only ever loaded from its decrypted copy in
@@ -181,7 +181,7 @@ Partial Public Class Dallalin_Form16
         Catch ex5 As Exception
             ' Errors here are only shown. The run continues with the report as far as it was set
             ' up.
-            MsgBox("Error while asigning database to report. Error :" & ex5.Message & vbCrLf & "Sub Report Name: " & subreport.Name)
+            MsgBox("Error while asigning database to report. Error :" & ex5.Message & vbCrLf & "Sub Report Name: " & If(subreport Is Nothing, "", subreport.Name))
         End Try
 
         'Add columns to the update table
@@ -190,7 +190,7 @@ Partial Public Class Dallalin_Form16
         ' iRecCounter.
         gUpdateTable.Rows.Clear()
 
-        lblStatus.Text = "Creating F16 ..."
+        Me.Invoke(Sub() lblStatus.Text = "Creating F16 ...")
         Application.DoEvents()
 
 
@@ -218,6 +218,7 @@ Partial Public Class Dallalin_Form16
                 iLoopCounter = iLoopCounter + 1
                 dtEndTime = Now
 
+                pauseCreating.WaitOne()
                 If BackgroundWorker1.CancellationPending Then   'Check if cancel clicked
                     e.Cancel = True
                     Exit Sub
@@ -291,7 +292,7 @@ Partial Public Class Dallalin_Form16
                         Exit Sub
                     End If
 
-                    lblStatus.Text = "Reading Data ..."
+                    Me.Invoke(Sub() lblStatus.Text = "Reading Data ...")
                     Application.DoEvents()
 
                     'Checking whether the data has been downloaded from the myitreturn site
@@ -302,8 +303,8 @@ Partial Public Class Dallalin_Form16
                         GoTo nextrec
                     End If
 
-                    Me.Text = i & "/" & gSelectedRecs.Rows.Count
-                    lblStatus.Text = "Creating Form16 ..."
+                    Me.Invoke(Sub() Me.Text = i & "/" & gSelectedRecs.Rows.Count)
+                    Me.Invoke(Sub() lblStatus.Text = "Creating Form16 ...")
                     Application.DoEvents()
                     gPreEmplrIncome = gSelectedRecs.Rows(i).Item("PreEmplrIncome").ToString
 
@@ -324,11 +325,13 @@ Partial Public Class Dallalin_Form16
                                 PassStr = ""
                             End If
 
-                            lblStatus.Text = "Signing Form16 ..."
+                            Me.Invoke(Sub() lblStatus.Text = "Signing Form16 ...")
                             Application.DoEvents()
                             ' A signing failure ends the whole run, not just this record, so no
-                            ' later record is processed.
+                            ' later record is processed; the report and its temp copy are released.
                             If SignPDF(Ifile, Ofile, PassStr) = False Then
+                                report.Close()
+                                If System.IO.File.Exists(sTempFilePath) Then System.IO.File.Delete(sTempFilePath)
                                 Exit Sub
                             End If
                             ' The unsigned copy is only removed after signing, so without gSign it
@@ -340,7 +343,7 @@ Partial Public Class Dallalin_Form16
 
                         '****Updating Record****
                         'UPDATING record
-                        lblStatus.Text = "Updating Record ..."
+                        Me.Invoke(Sub() lblStatus.Text = "Updating Record ...")
                         Application.DoEvents()
                         ' A row is added only for a created form, so iRecCounter counts created
                         ' forms while i counts all records.
@@ -362,10 +365,10 @@ Partial Public Class Dallalin_Form16
                     dIntervalInSeconds = DateDiff(DateInterval.Second, dtEndTime, Now)
 
                     ' Only created forms move the bar; skipped and failed records do not.
-                    ProgressBar1.Value += 1
-                    dgvProcess.Rows(0).Cells(1).Value = sRptCount
-                    Me.Text = sRptCount & "/" & gSelectedRecs.Rows.Count
-                    dgvProcess.Rows(1).Cells(1).Value = gSelectedRecs.Rows.Count
+                    Me.Invoke(Sub() ProgressBar1.Value += 1)
+                    Me.Invoke(Sub() dgvProcess.Rows(0).Cells(1).Value = sRptCount)
+                    Me.Invoke(Sub() Me.Text = sRptCount & "/" & gSelectedRecs.Rows.Count)
+                    Me.Invoke(Sub() dgvProcess.Rows(1).Cells(1).Value = gSelectedRecs.Rows.Count)
                     Application.DoEvents()
                     'if necessory show info after endtime
 
@@ -374,20 +377,20 @@ Partial Public Class Dallalin_Form16
                         ' Example: 50 records, 10 created and 3 seconds each gives (50 - 1 - 10) *
                         ' 3 = 117 seconds. DateDiff counts whole seconds, so a record done in
                         ' under a second gives 0 and this cell keeps its last value.
-                        dgvProcess.Rows(3).Cells(1).Value = SecondsToText((gSelectedRecs.Rows.Count - 1 - sRptCount) * dIntervalInSeconds)
+                        Me.Invoke(Sub() dgvProcess.Rows(3).Cells(1).Value = SecondsToText((gSelectedRecs.Rows.Count - 1 - sRptCount) * dIntervalInSeconds))
                     End If
 
                     ' Both branches give the same finish time; 117 seconds is added as 1.95
                     ' minutes.
                     If ((gSelectedRecs.Rows.Count - 1 - sRptCount) * dIntervalInSeconds) > 60 Then
-                        dgvProcess.Rows(4).Cells(1).Value = Format(Now.AddMinutes(((gSelectedRecs.Rows.Count - 1 - sRptCount) * dIntervalInSeconds) / 60), "hh:mm:ss tt")
+                        Me.Invoke(Sub() dgvProcess.Rows(4).Cells(1).Value = Format(Now.AddMinutes(((gSelectedRecs.Rows.Count - 1 - sRptCount) * dIntervalInSeconds) / 60), "hh:mm:ss tt"))
                     Else
-                        dgvProcess.Rows(4).Cells(1).Value = Format(Now.AddSeconds((gSelectedRecs.Rows.Count - 1 - sRptCount) * dIntervalInSeconds), "hh:mm:ss tt")
+                        Me.Invoke(Sub() dgvProcess.Rows(4).Cells(1).Value = Format(Now.AddSeconds((gSelectedRecs.Rows.Count - 1 - sRptCount) * dIntervalInSeconds), "hh:mm:ss tt"))
                     End If
 
-                    dgvProcess.Rows(5).Cells(1).Value = SecondsToText(DateDiff(DateInterval.Second, dtStartTime, Now))
+                    Me.Invoke(Sub() dgvProcess.Rows(5).Cells(1).Value = SecondsToText(DateDiff(DateInterval.Second, dtStartTime, Now)))
 
-                    lblStatus.Text = "Form16 Created"
+                    Me.Invoke(Sub() lblStatus.Text = "Form16 Created")
                     Application.DoEvents()
                 End If
 
@@ -410,6 +413,8 @@ nextrec:
                         System.Diagnostics.Process.Start(System.IO.Path.GetTempPath + "\Form16Error.log")
                     End If
                 End If
+                e.Cancel = True
+                Exit Sub
             Else
                 If (MsgBox("Finished generating forms. Time taken " & SecondsToText(dIntervalInSeconds) & ". Click 'Yes' to open the Form16 folder.", MsgBoxStyle.Information Or MsgBoxStyle.YesNo) = MsgBoxResult.Yes) Then
                     If gSign = True Then           'if sign is true show signed folder else show unsigned folder
@@ -440,15 +445,15 @@ nextrec:
             End Select
 
             ' The bar is set to marquee because this mode never sets its value.
-            ProgressBar1.Style = ProgressBarStyle.Marquee
+            Me.Invoke(Sub() ProgressBar1.Style = ProgressBarStyle.Marquee)
             Dim DataSetCount As Double = 100
             Dim DataSetBreak As Double = DataSetCount
             Dim lPdfFileCount As Integer
             Dim lRec As Integer
             Dim jTempFileCount As Integer
             Dim sTempPdfPath As String
-            dgvProcess.Rows(0).Cells(1).Value = 0  'No of F16CAA created
-            dgvProcess.Rows(1).Cells(1).Value = gDS_Data.Tables.Item("F16").Rows.Count 'Total F16CAA
+            Me.Invoke(Sub() dgvProcess.Rows(0).Cells(1).Value = 0)  'No of F16CAA created
+            Me.Invoke(Sub() dgvProcess.Rows(1).Cells(1).Value = gDS_Data.Tables.Item("F16").Rows.Count) 'Total F16CAA
             ' The loop variable is moved by hand after each batch, so Next starts the following
             ' batch. Example with 250 rows: the batches cover rows 0-99, 100-199 and 200-249.
             For lPdfFileCount = 0 To gDS_Data.Tables.Item("F16").Rows.Count - 1
@@ -459,6 +464,7 @@ nextrec:
                 dtEndTime = Now
 
                 'Start timer from here
+                pauseCreating.WaitOne()
                 If BackgroundWorker1.CancellationPending Then   'Check if cancel clicked
                     e.Cancel = True
                     Exit Sub
@@ -492,13 +498,13 @@ nextrec:
 getrecount:
                 'Create form16 here
                 sTempPdfPath = System.IO.Path.GetTempFileName & ".pdf"
-                lblStatus.Text = "Creating Form16 ..."
+                Me.Invoke(Sub() lblStatus.Text = "Creating Form16 ...")
                 Application.DoEvents()
 
                 ' On failure, Try_Again decides whether to rebuild the same batch under a new temp
                 ' path. There is no retry limit while it returns True.
                 If GenerateForm16_Turbo(newDS, sTempPdfPath) <> "" Then
-                    lblStatus.Text = "Error occured trying to recover..."
+                    Me.Invoke(Sub() lblStatus.Text = "Error occured trying to recover...")
                     Application.DoEvents()
                     If Try_Again() = False Then
                         MsgBox("Unable to recover error.", MsgBoxStyle.Critical)
@@ -595,7 +601,7 @@ getrecount:
 
                     iSplitCounter += 1
                 Next
-                lblStatus.Text = "Organising F16 ..."
+                Me.Invoke(Sub() lblStatus.Text = "Organising F16 ...")
                 Application.DoEvents()
                 Main_Split(sTempPdfPath, arrOrgFiles, RecCounter, sSection80G_GrossAmount1, newDS.Tables.Item("F16").Rows.Count, arrPans, bExtraF16)
 
@@ -607,53 +613,56 @@ getrecount:
                 End Try
 
                 'Signing splitted files
-                lblStatus.Text = "Signing F16 ..."
+                Me.Invoke(Sub() lblStatus.Text = "Signing F16 ...")
                 Application.DoEvents()
                 For jTempFileCount = 0 To arrOrgFiles.Length - 1
                     ' Unlike normal mode, the unsigned file is deleted after signing whether or
-                    ' not chkDeleteUnsigned is ticked, and a False result from SignPDF does not
-                    ' stop the run.
+                    ' not chkDeleteUnsigned is ticked. As in normal mode, a signing failure ends
+                    ' the run and keeps that unsigned file.
                     If gSign = True Then
-                        SignPDF(arrOrgFiles(jTempFileCount), arrSplFiles(jTempFileCount), arrPwd(jTempFileCount))
+                        If SignPDF(arrOrgFiles(jTempFileCount), arrSplFiles(jTempFileCount), arrPwd(jTempFileCount)) = False Then Exit Sub
                         If System.IO.File.Exists(arrOrgFiles(jTempFileCount)) Then System.IO.File.Delete(arrOrgFiles(jTempFileCount))
                     End If
 
                     ' This counts every split file, signed or not.
-                    dgvProcess.Rows(0).Cells(1).Value += 1
+                    Me.Invoke(Sub() dgvProcess.Rows(0).Cells(1).Value += 1)
                 Next
                 dIntervalInSeconds = DateDiff(DateInterval.Second, dtEndTime, Now)
 
+                ' The rows are read in the same Employee_Serial_Number order that filled the arrays.
+                iSplitCounter = 0
                 For Each drF16 As DataRow In newDS.Tables.Item("F16").Select("", "Employee_Serial_Number")
                     'Updating record()
                     gUpdateTable.Rows.Add()
                     gUpdateTable.Rows(iRecCounter).Item("EmpNo") = drF16("Employee_Serial_Number").ToString()
-                    gUpdateTable.Rows(iRecCounter).Item("PDFFilePath") = IIf(gSign = True, arrSplFiles(newDS.Tables.Item("F16").Rows.IndexOf(drF16)), arrOrgFiles(newDS.Tables.Item("F16").Rows.IndexOf(drF16)))
-                    gUpdateTable.Rows(iRecCounter).Item("Password") = arrPwd(newDS.Tables.Item("F16").Rows.IndexOf(drF16))
+                    gUpdateTable.Rows(iRecCounter).Item("PDFFilePath") = IIf(gSign = True, arrSplFiles(iSplitCounter), arrOrgFiles(iSplitCounter))
+                    gUpdateTable.Rows(iRecCounter).Item("Password") = arrPwd(iSplitCounter)
                     gUpdateTable.Rows(iRecCounter).Item("Status") = "Created on " & Format(Now, "dd/MM/yyyy hh:mm tt")
                     iRecCounter = iRecCounter + 1
+                    iSplitCounter += 1
                 Next
 
-                Me.Text = dgvProcess.Rows(0).Cells(1).Value & "/" & gDS_Data.Tables.Item("F16").Rows.Count
+                Me.Invoke(Sub() Me.Text = dgvProcess.Rows(0).Cells(1).Value & "/" & gDS_Data.Tables.Item("F16").Rows.Count)
                 ' sRptCount is read back from the grid counter, which counts the files of finished
                 ' batches.
                 sRptCount = Val(dgvProcess.Rows(0).Cells(1).Value.ToString)
                 If dIntervalInSeconds > 0 Then
                     ' Remaining time is the batches left times this batch's duration. Example: 250
                     ' rows, 100 done and 40 seconds per batch gives (2.5 - 1.0) * 40 = 60 seconds.
-                    dgvProcess.Rows(3).Cells(1).Value = SecondsToText(((gDS_Data.Tables.Item("F16").Rows.Count / DataSetCount) - (sRptCount / DataSetCount)) * dIntervalInSeconds)
+                    Me.Invoke(Sub() dgvProcess.Rows(3).Cells(1).Value = SecondsToText(((gDS_Data.Tables.Item("F16").Rows.Count / DataSetCount) - (sRptCount / DataSetCount)) * dIntervalInSeconds))
                 End If
                 If (((gSelectedRecs.Rows.Count / DataSetCount) - (sRptCount / DataSetCount)) * dIntervalInSeconds) > 60 Then
-                    dgvProcess.Rows(4).Cells(1).Value = Format(Now.AddMinutes((((gDS_Data.Tables.Item("F16").Rows.Count / DataSetCount) - (sRptCount / DataSetCount)) * dIntervalInSeconds) / 60), "hh:mm:ss tt")
+                    Me.Invoke(Sub() dgvProcess.Rows(4).Cells(1).Value = Format(Now.AddMinutes((((gDS_Data.Tables.Item("F16").Rows.Count / DataSetCount) - (sRptCount / DataSetCount)) * dIntervalInSeconds) / 60), "hh:mm:ss tt"))
                 Else
-                    dgvProcess.Rows(4).Cells(1).Value = Format(Now.AddSeconds(((gDS_Data.Tables.Item("F16").Rows.Count / DataSetCount) - (sRptCount / DataSetCount)) * dIntervalInSeconds), "hh:mm:ss tt")
+                    Me.Invoke(Sub() dgvProcess.Rows(4).Cells(1).Value = Format(Now.AddSeconds(((gDS_Data.Tables.Item("F16").Rows.Count / DataSetCount) - (sRptCount / DataSetCount)) * dIntervalInSeconds), "hh:mm:ss tt"))
                 End If
-                dgvProcess.Rows(5).Cells(1).Value = SecondsToText(DateDiff(DateInterval.Second, dtStartTime, Now))
+                Me.Invoke(Sub() dgvProcess.Rows(5).Cells(1).Value = SecondsToText(DateDiff(DateInterval.Second, dtStartTime, Now)))
 
-                lblStatus.Text = "Form16 Created"
+                Me.Invoke(Sub() lblStatus.Text = "Form16 Created")
                 Application.DoEvents()
 
                 'Recording in Database
-                lblStatus.Text = "Updating Records ..."
+                Me.Invoke(Sub() lblStatus.Text = "Updating Records ...")
                 Application.DoEvents()
 
                 ' Cancel is only checked at the start and end of a batch, so a cancel during a
@@ -667,8 +676,7 @@ getrecount:
         End If
 
 
-        ' This is reached after turbo mode, and after normal mode only when some forms were not
-        ' created; the other normal-mode path exits earlier.
+        ' This is reached after turbo mode only; normal mode exits earlier.
         report.Close()
         report.Dispose()
         If System.IO.File.Exists(sTempFilePath) Then System.IO.File.Delete(sTempFilePath)

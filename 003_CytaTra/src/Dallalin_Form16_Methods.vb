@@ -112,7 +112,7 @@ Partial Public Class Dallalin_Form16
                 r.Item("Covering_Page_Text") = Me.TxtCoveringText.Text
                 r.Item("Form16_Note") = Me.txtForm16Note.Text
                 r.Item("Form12BA_Note") = Me.txtForm12BANote.Text
-                r.Item("PageFooterName") = Me.txtFooterName.Text
+                r.Item("PageFooterName") = UCase(Trim(Me.txtFooterName.Text))
                 r.Item("PdfName") = Me.cmbPdfName.Text
                 r.Item("IsShowTDSDeclaration") = chkPreEmplr.Checked
                 r.Item("TDSDeclaration") = Me.txtTDSPrevDecText.Text

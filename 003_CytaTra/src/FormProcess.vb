@@ -3,6 +3,8 @@ Imports System.Threading
 
 Public Class FormProcess
     Dim thrCreateForm16 As Thread
+    ' Closed while the confirm box of Cancel is open; the worker waits on it before each employee.
+    Dim pauseSending As New ManualResetEvent(True)
     Dim IDCheck As String = ""
     Dim gSMTPIP As String = ""
     Dim gSMTPPort As String = ""
@@ -28,20 +30,20 @@ Public Class FormProcess
         If BackgroundWorker1.IsBusy Then
             lblStatus.Text = "Canceling Sending ..."
             Application.DoEvents()
-            ' Pauses sending while the user decides. Both answers below call Resume, so the worker
-            ' is never left suspended.
-            thrCreateForm16.Suspend()
+            ' Pauses sending before the next employee while the user decides. Both answers below
+            ' open the gate again, so the worker is never left waiting.
+            pauseSending.Reset()
             Dim myDominantMessageBtn As MsgBoxResult = MsgBox("Are you sure you want to abort sending mail(s)?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question)
             If (myDominantMessageBtn = MsgBoxResult.Yes) Then
-                thrCreateForm16.Resume()
-                Application.DoEvents()
-                ' This only sets a flag. The loop checks it before each employee and after each
-                ' send, so the mail in progress still finishes.
                 BackgroundWorker1.CancelAsync()
+                Application.DoEvents()
+                ' This only sets a flag, before the gate opens. The loop checks it before each
+                ' employee and after each send, so the mail in progress still finishes.
+                pauseSending.Set()
             Else
                 lblStatus.Text = "Resume Sending ..."
                 Application.DoEvents()
-                thrCreateForm16.Resume()
+                pauseSending.Set()
                 lblStatus.Text = "Sending ..."
                 Application.DoEvents()
             End If
@@ -53,8 +55,8 @@ Public Class FormProcess
     End Sub
     Private Sub BackgroundWorker1_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker1.DoWork
 
-        ' Keeps the worker's own thread so the Cancel button can pause it while the confirmation
-        ' prompt is open.
+        ' Keeps the worker's own thread; the Cancel button pauses the loop through pauseSending
+        ' while the confirmation prompt is open.
         thrCreateForm16 = Thread.CurrentThread
         Control.CheckForIllegalCrossThreadCalls = False
         Dim dtSelected As New DataTable
@@ -77,6 +79,7 @@ Public Class FormProcess
             Return
         End If
         For i = 0 To dtSelected.Rows.Count - 1
+            pauseSending.WaitOne()
             If BackgroundWorker1.CancellationPending Then
                 e.Cancel = True
                 Return
@@ -151,29 +154,29 @@ Public Class FormProcess
                                 obj.txtCCAddress.Text)
                     End If
                 End If
-                ' When this block runs, IsSent is replaced by the result of the password mail, and
-                ' that is the status that gets recorded.
+                ' The password mail carries no attachment, and the employee counts as sent only
+                ' when both mails went out.
                 If obj.rbSendInSeparateMail.Checked And obj.ChkSendPassword.Checked Then
                     gBody = Replace(Replace(obj.txtPwdBody.Text, "<Form Name>", gFormName), "<Password>", _
                                     dtSelected.Rows(i)("PAN").ToString)
                     If obj.rbMSOutlook.Checked Then
-                        IsSent = sendMAPImail(gFromEmailAddress, gFromEmailName, gFrom, dtSelected.Rows(i)("EmpName").ToString, obj.TxtEmailSubject.Text, _
-                                             gBody, gAttachmentFile, obj.txtCCAddress.Text)
+                        IsSent = sendMAPImail(gFromEmailAddress, gFromEmailName, gFrom, dtSelected.Rows(i)("EmpName").ToString, obj.txtPwdSubject.Text, _
+                                             gBody, "", obj.txtCCAddress.Text) And IsSent
                     ElseIf obj.CheckBoxSMPTPServerCredentials.Checked = False Then
-                        IsSent = sendSMTPMAil(gFromEmailAddress, gFromEmailName, gFrom, dtSelected.Rows(i)("EmpName").ToString, obj.TxtEmailSubject.Text, _
-                                             gBody, gAttachmentFile, Trim(obj.TxtIP.Text), Trim(obj.TxtPort.Text), obj.txtCCAddress.Text)
+                        IsSent = sendSMTPMAil(gFromEmailAddress, gFromEmailName, gFrom, dtSelected.Rows(i)("EmpName").ToString, obj.txtPwdSubject.Text, _
+                                             gBody, "", Trim(obj.TxtIP.Text), Trim(obj.TxtPort.Text), obj.txtCCAddress.Text) And IsSent
                     Else
-                        IsSent = SendMailOneAttachment(gFromEmailAddress, gFromEmailName, gFrom, dtSelected.Rows(i)("EmpName").ToString, obj.TxtEmailSubject.Text, _
-                                             gBody, gAttachmentFile, Trim(obj.TxtIP.Text), Trim(obj.TxtPort.Text), obj.txtCCAddress.Text)
+                        IsSent = SendMailOneAttachment(gFromEmailAddress, gFromEmailName, gFrom, dtSelected.Rows(i)("EmpName").ToString, obj.txtPwdSubject.Text, _
+                                             gBody, "", Trim(obj.TxtIP.Text), Trim(obj.TxtPort.Text), obj.txtCCAddress.Text) And IsSent
                     End If
 
                 End If
                 ' Each status row holds EmpCode, the send time, and either Success or the failure
                 ' text with gErrMail.
-                gUpdateTable.Rows.Add()
-                gUpdateTable.Rows(i).Item(0) = dtSelected.Rows(i)("EmpCode").ToString
-                gUpdateTable.Rows(i).Item(1) = Now()
-                gUpdateTable.Rows(i).Item(2) = IIf(IsSent, "Success", "Failed, Error:" & gErrMail)
+                Dim updRow As DataRow = gUpdateTable.Rows.Add()
+                updRow.Item(0) = dtSelected.Rows(i)("EmpCode").ToString
+                updRow.Item(1) = Now()
+                updRow.Item(2) = IIf(IsSent, "Success", "Failed, Error:" & gErrMail)
                 If Not IsSent Then
                     File.AppendAllText(My.Computer.FileSystem.GetParentPath(gOptionsFilePath) + "\EmailSendLog.Log",
                                 "Mail was not sent to " & dtSelected.Rows(i)("EmpName").ToString & "[" & dtSelected.Rows(i)("Email").ToString & "] on " & Date.Now & IIf(gErrMail <> "", vbCrLf & " Error:" & gErrMail, "") & vbCrLf)
@@ -185,8 +188,10 @@ Public Class FormProcess
                 gErrMail = ""
                 ' The bar shows index i while the label shows i+1. After the third row (i=2) of
                 ' 10, it reads "Sent 3/10".
-                ProgressBar1.Value = i
-                lblStatus.Text = "Sent " & ProgressBar1.Value + 1 & "/" & dtSelected.Rows.Count
+                Me.Invoke(Sub()
+                              ProgressBar1.Value = i
+                              lblStatus.Text = "Sent " & ProgressBar1.Value + 1 & "/" & dtSelected.Rows.Count
+                          End Sub)
                 If BackgroundWorker1.CancellationPending Then
                     e.Cancel = True
                     Return
@@ -197,7 +202,7 @@ Public Class FormProcess
                 ' An exception is logged for this employee only, and the loop moves on to the next
                 ' one.
                 File.AppendAllText(My.Computer.FileSystem.GetParentPath(gOptionsFilePath) + "\EmailSendLog.Log",
-                                     dtSelected.Rows(i)("EmpName").ToString & " -  Sending Mail Failed." & IIf(gErrMail <> "", vbCrLf & " Error:" & gErrMail, "") & vbCrLf)
+                                     dtSelected.Rows(i)("EmpName").ToString & " -  Sending Mail Failed." & vbCrLf & " Error:" & IIf(gErrMail <> "", gErrMail, ex.Message) & vbCrLf)
                 gErrMail = ""
             End Try
         Next
@@ -252,10 +257,10 @@ Public Class FormProcess
     End Sub
 
     ''' <summary>
-    ''' Runs after a normal finish, a cancel, or an early exit, and then closes the form.
+    ''' Runs after a normal finish, a cancel, an error, or an early exit, says which, and then closes the form.
     ''' </summary>
     Private Sub BackgroundWorker1_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BackgroundWorker1.RunWorkerCompleted
-        MsgBox("Sending mails was completed. Please see log " +
+        MsgBox(If(e.Error IsNot Nothing, "Sending mails failed. Error: " & e.Error.Message & ". ", If(e.Cancelled, "Sending mails was cancelled. ", "Sending mails was completed. ")) & "Please see log " +
                 My.Computer.FileSystem.GetParentPath(gOptionsFilePath) +
                 "\EmailSendLog.Log for all mails.", MsgBoxStyle.Information)
         btnStart.Enabled = True

@@ -637,7 +637,7 @@ SendToir:
     ''' <returns></returns>
     ''' <remarks></remarks>
     Function CreatemyITreturnLink(ByVal EmpCode As String, _
-                    ByVal sMTRPart As String) As Boolean
+                    ByVal sMTRPart As String, Optional ByRef sLink As String = "") As Boolean
         Dim LoopRowCount As Integer = 0
 
         Dim sLocationsLink As String
@@ -652,8 +652,8 @@ SendToir:
 
         Try
             ' The payload is sMTRPart, gDeductorString and AYear, followed by ^. ASCII encoding
-            ' turns any non-ASCII character into ? before Base64. The function returns True
-            ' whenever no exception occurs.
+            ' turns any non-ASCII character into ? before Base64. The link is handed back in
+            ' sLink, and the function returns True whenever no exception occurs.
             sMTR = sMTRPart & gDeductorString & AYear & "^"
 
             Dim data(Len(sMTR)) As Byte
@@ -662,6 +662,7 @@ SendToir:
             ' RID carries the trimmed TAN, and Input carries the Base64 payload.
             Base64Str = "?RID=" & Trim(gTAN) & "&Input=" & Convert.ToBase64String(data)
             sZGMTR = "http://www.efile-portal.example/Default.aspx" & Base64Str
+            sLink = sZGMTR
             Return True
         Catch ex As Exception
             MsgBox("Error While Creating Link CreatemyITreturnLink() For Employee ='" & EmpCode & "' Error:" & ex.Message, vbCritical + vbOKOnly)
@@ -1479,6 +1480,7 @@ SendToir:
             AttachmentArr = Split(AttachmentFile, ",")
 
             For Each sFileName As String In AttachmentArr
+                If sFileName = "" Then Continue For
                 objOutAttach = objOutAttachS.Add(sFileName, , CDbl(FilePosToInsert) + 1, strAttachFileString)
             Next
 
@@ -1562,24 +1564,24 @@ SendToir:
             Dim AttachmentArr() As String
             AttachmentArr = Split(AttachmentFile, ",")
             For Each lAtt As String In AttachmentArr
+                If lAtt = "" Then Continue For
                 Dim Attachments As New System.Net.Mail.Attachment(lAtt)
                 oMessage.Attachments.Add(Attachments)
             Next
 
-            ' The message is written into the pickup folder that the SmtpPickupDirectory setting
-            ' names instead of connecting to strSMTPServer. So neither the server name nor
-            ' SMTPServerPort affects delivery.
-            [client].DeliveryMethod = System.Net.Mail.SmtpDeliveryMethod.SpecifiedPickupDirectory
-            [client].PickupDirectoryLocation = IO.Directory.CreateDirectory(IO.Path.Combine(My.Application.Info.DirectoryPath, System.Configuration.ConfigurationManager.AppSettings("SmtpPickupDirectory"))).FullName
+            ' The message is handed to strSMTPServer, on SMTPServerPort when one is given.
+            [client].DeliveryMethod = System.Net.Mail.SmtpDeliveryMethod.Network
+            If SMTPServerPort <> "" Then [client].Port = SMTPServerPort
 
             [client].Send(oMessage)
+            oMessage.Dispose()
 
             Return True
         Catch
 
-            ' This path records the error only in the local sErrMail; gErrMail keeps its previous
-            ' value.
+            ' The error is also left in gErrMail for the caller, as the other senders do.
             sErrMail = Err.Description
+            gErrMail = sErrMail
 
             If InStr(sErrMail, "80080005") > 0 Then
                 FormErrRecover.ShowDialog()
@@ -1632,6 +1634,7 @@ SendToir:
             Dim AttachmentArr() As String
             AttachmentArr = Split(AttachmentFile, ",")
             For Each lAtt As String In AttachmentArr
+                If lAtt = "" Then Continue For
                 Dim Attachments As New System.Net.Mail.Attachment(lAtt)
                 oMail.Attachments.Add(Attachments)
             Next
@@ -1644,6 +1647,8 @@ SendToir:
             oSMTP.Port = SMTPServerPort
 
             oSMTP.Credentials = oCredentials
+            ' The login goes over an encrypted (STARTTLS) connection only.
+            oSMTP.EnableSsl = True
 
             'Send the message.
             oSMTP.Send(oMail)
@@ -1658,6 +1663,9 @@ SendToir:
             End If
 
             Return False
+        Finally
+            ' Releases the attached files.
+            oMail.Dispose()
         End Try
 
     End Function
