@@ -63,19 +63,27 @@ Public Class MailingTests
         WriteEmployeesCertificates()
         Using server As New SmtpTestServer, answers As New MessageBoxAnswerer(DialogResult.Yes)
             Using window = OpenMainWindow()
-                WhileOpen(Of CytaTra.DallalinEmailControl)(AddressOf window.OpenForm16Mail,
-                    Sub(mail)
-                        mail.Dallalin_AllowMailing = True
-                        mail.rbSMTP.Checked = True
-                        mail.TxtIP.Text = "127.0.0.1"
-                        mail.TxtPort.Text = server.Port.ToString()
-                        mail.CheckBoxSMPTPServerCredentials.Checked = True
-                        mail.txtUserName.Text = "mailer"
-                        mail.txtPwd.Text = "secret"
-                        mail.ChkSendPassword.Checked = True
-                        mail.rbSendInSeparateMail.Checked = True
-                        mail.OK_Button.PerformClick()
-                    End Sub)
+                Dim mailing = Sub(extraFile As String)
+                                  WhileOpen(Of CytaTra.DallalinEmailControl)(AddressOf window.OpenForm16Mail,
+                                    Sub(mail)
+                                        mail.Dallalin_AllowMailing = True
+                                        mail.rbSMTP.Checked = True
+                                        mail.TxtIP.Text = "127.0.0.1"
+                                        mail.TxtPort.Text = server.Port.ToString()
+                                        mail.CheckBoxSMPTPServerCredentials.Checked = True
+                                        mail.txtUserName.Text = "mailer"
+                                        mail.txtPwd.Text = "secret"
+                                        mail.ChkSendPassword.Checked = True
+                                        mail.rbSendInSeparateMail.Checked = True
+                                        If extraFile <> "" Then mail.ListBoxFileNames.Items.Add(extraFile)
+                                        mail.OK_Button.PerformClick()
+                                    End Sub)
+                              End Sub
+                ' A certificate mail that fails leaves its employee failed, though the password mail went out.
+                mailing(Path.Combine(NewFolder(), "missing.txt"))
+                Assert.That(CytaTra.ModuleMain.gUpdateTable.Rows.Cast(Of DataRow).Select(Function(r) r("Status").ToString().Split(":"c)(0)), [Is].EqualTo({"Failed, Error", "Failed, Error", "Failed, Error"}))
+                server.Messages.Clear()
+                mailing("")
             End Using
             Assert.That(server.Messages.Select(Function(m) m.Encrypted).Distinct(), [Is].EqualTo({True}), "the login goes over an encrypted connection")
             Dim passwordMails = server.Messages.Where(Function(m) m.Data.Contains("Subject: Password for Digitally Signed Document")).ToList()
