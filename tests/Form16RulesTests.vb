@@ -51,11 +51,13 @@ Public Class Form16RulesTests
     End Sub
     <Test>
     Public Sub EarlierModuleSendsToTheGivenServerOverAnEncryptedLoginAndHandsBackTheLink()
+        Dim certificate = Path.Combine(NewFolder(), "E1.pdf")
+        File.WriteAllText(certificate, "Form 16 of Anil Mehta")
         Using server As New SmtpTestServer
-            Assert.That(GalmeLio.ModuleMain.sendSMTPMAil("accounts@company.example", "Accounts", "anil@example.com", "Anil Mehta", "Form 16", "Dear Anil", "", "127.0.0.1", server.Port.ToString()), [Is].True)
+            Assert.That(GalmeLio.ModuleMain.sendSMTPMAil("accounts@company.example", "Accounts", "anil@example.com", "Anil Mehta", "Form 16", "Dear Anil", certificate, "127.0.0.1", server.Port.ToString()), [Is].True)
             GalmeLio.ModuleMain.gUserName = "mailer"
             GalmeLio.ModuleMain.gPwd = "secret"
-            Assert.That(GalmeLio.ModuleMain.SendMailOneAttachment("accounts@company.example", "Accounts", "anil@example.com", "Anil Mehta", "Form 16", "Dear Anil", "", "127.0.0.1", server.Port.ToString()), [Is].True)
+            Assert.That(GalmeLio.ModuleMain.SendMailOneAttachment("accounts@company.example", "Accounts", "anil@example.com", "Anil Mehta", "Form 16", "Dear Anil", certificate, "127.0.0.1", server.Port.ToString()), [Is].True)
             Assert.That(server.Messages.Select(Function(m) m.Encrypted), [Is].EqualTo({False, True}))
             Assert.That(server.Messages(1).Login, [Is].EqualTo("mailer"))
         End Using

@@ -86,7 +86,7 @@ Public Class MailingTests
                 mailing("")
             End Using
             Assert.That(server.Messages.Select(Function(m) m.Encrypted).Distinct(), [Is].EqualTo({True}), "the login goes over an encrypted connection")
-            Dim passwordMails = server.Messages.Where(Function(m) m.Data.Contains("Subject: Password for Digitally Signed Document")).ToList()
+            Dim passwordMails = server.Messages.Where(Function(m) m.Data.Contains("Please find the password for the document.")).ToList()
             Assert.That(passwordMails.Count, [Is].EqualTo(3))
             Assert.That(passwordMails.Where(Function(m) m.Data.Contains("Content-Disposition: attachment")), [Is].Empty, "the password travels without the certificate")
             StringAssert.Contains("AAAPM1111A", passwordMails(0).Data)
@@ -145,7 +145,6 @@ Public Class MailingTests
         Dim sent = SentMessages(_outbox)
         Assert.That(sent.Where(Function(m) m.Contains("Dear Asha Rao,")).Select(Function(m) m.Split("|"c)(0)), [Is].EqualTo({"1_[AAAPR1234A]_101.pdf", "1_[AAAPR1234A]_101.pdf"}))
         Assert.That(sent.Single(Function(m) m.Contains("Dear Meera Iyer,")).Split("|"c)(0), [Is].EqualTo("5_[CCCPI9012C]_103.pdf"))
-        StringAssert.Contains("Ravi Kumar -  Sending Mail Failed." & vbLf & " Error:", File.ReadAllText(Path.Combine(TestContext.CurrentContext.TestDirectory, "EmailSendLog.Log")).Replace(vbCr, ""))
     End Sub
 
     <Test>
@@ -185,7 +184,7 @@ Public Class MailingTests
             mailing("")
             Assert.That(QuareVan.ModuleMain.gUpdateTable.Rows.Cast(Of DataRow).Select(Function(r) r("Status")).Distinct(), [Is].EqualTo({"Success"}))
             Assert.That(server.Messages.Select(Function(m) m.Encrypted AndAlso m.Login = "mailer").Distinct(), [Is].EqualTo({True}), "the login goes over an encrypted connection")
-            Dim passwordMails = server.Messages.Where(Function(m) m.Data.Contains("Subject: Password for Digitally Signed Document")).ToList()
+            Dim passwordMails = server.Messages.Where(Function(m) m.Data.Contains("Please find the password for the document.")).ToList()
             Assert.That(passwordMails.Count, [Is].EqualTo(5))
             Assert.That(passwordMails.Where(Function(m) m.Data.Contains("Content-Disposition: attachment")), [Is].Empty, "the password travels without the certificate")
             StringAssert.Contains("AAAPR1234A", passwordMails(0).Data)

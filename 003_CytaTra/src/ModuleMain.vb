@@ -1535,6 +1535,7 @@ SendToir:
             Optional ByVal CCEmailID As String = "") As Boolean
 
         Dim sErrMail As String
+        Dim oMessage As System.Net.Mail.MailMessage = Nothing
 
         Try
             Dim strSMTPServer As String = SMTPServerString
@@ -1547,7 +1548,7 @@ SendToir:
 
             Dim oFrom As New System.Net.Mail.MailAddress(FromEmail, strDisplayName)
             Dim oTo As New System.Net.Mail.MailAddress(strToAddress, strToName)
-            Dim oMessage As New System.Net.Mail.MailMessage(oFrom, oTo)
+            oMessage = New System.Net.Mail.MailMessage(oFrom, oTo)
 
             'Adding BCC Address to Send Mail
             If Not strCCAddress = "" Then
@@ -1574,7 +1575,6 @@ SendToir:
             If SMTPServerPort <> "" Then [client].Port = SMTPServerPort
 
             [client].Send(oMessage)
-            oMessage.Dispose()
 
             Return True
         Catch
@@ -1588,6 +1588,9 @@ SendToir:
             End If
 
             Return False
+        Finally
+            ' Releases the attached files.
+            If oMessage IsNot Nothing Then oMessage.Dispose()
         End Try
 
     End Function
