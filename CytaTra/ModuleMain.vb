@@ -1430,9 +1430,7 @@ SendToir:
             Dim objOutAttach As Outlook.Attachment
             Dim objOutAttachS As Outlook.Attachments
             Dim objMailItem As Outlook._MailItem
-            Dim FilePosToInsert As String
-            Dim strAttachFileString As String
-            Dim AttachmentFileName As String
+            Dim FilePosToInsert As Integer
 
             ' Outlook is driven through COM interop, so a machine without Outlook fails here and
             ' goes to the Catch.
@@ -1461,15 +1459,12 @@ SendToir:
             End If
 
             '-------------Attachment Code.--------------------------------
-            AttachmentFileName = AttachmentFile
-            strAttachFileString = gFormName
-
             If gHTMLPath = "" Then
                 ' Attachments are inserted at body length plus one, which places them after the
                 ' body text. Every attachment gets gFormName as its display name.
-                FilePosToInsert = CStr(objMailItem.Body.Length)
+                FilePosToInsert = objMailItem.Body.Length
             Else
-                FilePosToInsert = CStr(objMailItem.HTMLBody.Length)
+                FilePosToInsert = objMailItem.HTMLBody.Length
             End If
 
             objOutAttachS = objMailItem.Attachments
@@ -1481,7 +1476,7 @@ SendToir:
 
             For Each sFileName As String In AttachmentArr
                 If sFileName = "" Then Continue For
-                objOutAttach = objOutAttachS.Add(sFileName, , CDbl(FilePosToInsert) + 1, strAttachFileString)
+                objOutAttach = objOutAttachS.Add(sFileName, , FilePosToInsert + 1, gFormName)
             Next
 
             objMailItem.Send()
@@ -1534,26 +1529,19 @@ SendToir:
             Optional ByVal SMTPServerPort As String = "", _
             Optional ByVal CCEmailID As String = "") As Boolean
 
-        Dim sErrMail As String
         Dim oMessage As System.Net.Mail.MailMessage = Nothing
 
         Try
-            Dim strSMTPServer As String = SMTPServerString
-            Dim strToAddress As String = sendToEmail
-            Dim strToName As String = sendToName
-            Dim strDisplayName As String = FromEmailName
-            Dim strCCAddress As String = CCEmailID
+            Dim [client] As New System.Net.Mail.SmtpClient(SMTPServerString)
 
-            Dim [client] As New System.Net.Mail.SmtpClient(strSMTPServer)
-
-            Dim oFrom As New System.Net.Mail.MailAddress(FromEmail, strDisplayName)
-            Dim oTo As New System.Net.Mail.MailAddress(strToAddress, strToName)
+            Dim oFrom As New System.Net.Mail.MailAddress(FromEmail, FromEmailName)
+            Dim oTo As New System.Net.Mail.MailAddress(sendToEmail, sendToName)
             oMessage = New System.Net.Mail.MailMessage(oFrom, oTo)
 
             'Adding BCC Address to Send Mail
-            If Not strCCAddress = "" Then
+            If Not CCEmailID = "" Then
                 ' Bcc.Add accepts a single address or a comma-separated list.
-                oMessage.Bcc.Add(strCCAddress)
+                oMessage.Bcc.Add(CCEmailID)
             End If
 
             oMessage.Subject = Subject
@@ -1570,7 +1558,7 @@ SendToir:
                 oMessage.Attachments.Add(Attachments)
             Next
 
-            ' The message is handed to strSMTPServer, on SMTPServerPort when one is given.
+            ' The message is handed to SMTPServerString, on SMTPServerPort when one is given.
             [client].DeliveryMethod = System.Net.Mail.SmtpDeliveryMethod.Network
             If SMTPServerPort <> "" Then [client].Port = SMTPServerPort
 
@@ -1580,10 +1568,9 @@ SendToir:
         Catch
 
             ' The error is also left in gErrMail for the caller, as the other senders do.
-            sErrMail = Err.Description
-            gErrMail = sErrMail
+            gErrMail = Err.Description
 
-            If InStr(sErrMail, "80080005") > 0 Then
+            If InStr(gErrMail, "80080005") > 0 Then
                 FormErrRecover.ShowDialog()
             End If
 

@@ -208,8 +208,8 @@ Module ModuleMain
         Dim sSop As String = ""
         Dim iTmpCol As Integer = 0
         Dim reportTXTobject As CrystalDecisions.CrystalReports.Engine.TextObject
-        Dim report6 As CrystalDecisions.CrystalReports.Engine.BoxObject
-        Dim reportFoct As CrystalDecisions.CrystalReports.Engine.FieldObject
+        Dim LogoBox As CrystalDecisions.CrystalReports.Engine.BoxObject
+        Dim NODSE_4 As CrystalDecisions.CrystalReports.Engine.FieldObject
 
         Dim ReportBlobFieldObj As CrystalDecisions.CrystalReports.Engine.BlobFieldObject
 
@@ -229,22 +229,22 @@ Module ModuleMain
             ' string. Only rows whose serial number matches exactly are printed.
             report.RecordSelectionFormula = "{F16.Employee_Serial_Number}='" & Replace(EmpCode, "'", "''") & "'"
 
-            report6 = report.ReportDefinition.Sections(1).ReportObjects("Box6")
-            reportFoct = report.ReportDefinition.Sections(1).ReportObjects("NameofDeductorSellerEmployer4")
+            LogoBox = report.ReportDefinition.Sections(1).ReportObjects("Box6")
+            NODSE_4 = report.ReportDefinition.Sections(1).ReportObjects("NameofDeductorSellerEmployer4")
 
             ' Positions and widths are in twips. Without a logo the employer name spans the page
             ' and is centred. With a logo it moves right to leave the left area free, and the box
             ' moves with it.
             If gIsLogoAvbl = False Then
-                reportFoct.Left = 222
-                reportFoct.Width = 10419
-                reportFoct.ObjectFormat.HorizontalAlignment = CrystalDecisions.Shared.Alignment.HorizontalCenterAlign
-                report6.Left = 145
+                NODSE_4.Left = 222
+                NODSE_4.Width = 10419
+                NODSE_4.ObjectFormat.HorizontalAlignment = CrystalDecisions.Shared.Alignment.HorizontalCenterAlign
+                LogoBox.Left = 145
             Else
-                reportFoct.Left = 4033
-                reportFoct.Width = 6534
-                reportFoct.ObjectFormat.HorizontalAlignment = CrystalDecisions.Shared.Alignment.RightAlign
-                report6.Left = 3885
+                NODSE_4.Left = 4033
+                NODSE_4.Width = 6534
+                NODSE_4.ObjectFormat.HorizontalAlignment = CrystalDecisions.Shared.Alignment.RightAlign
+                LogoBox.Left = 3885
             End If
 
             ' Only a stored height of exactly 1210 moves the logo to the top left and resizes it.
@@ -1110,10 +1110,9 @@ Module ModuleMain
         Dim oAttach As Outlook.Attachment
         Dim oAttachs As Outlook.Attachments
         Dim SplitAttachment As String
-        Dim BodyLen As String
+        Dim BodyLen As Integer
         Dim Attachments() As String
         Dim attachno As Integer
-        Dim mViewType As String
 
         Try
             ol = New Outlook.Application
@@ -1134,8 +1133,6 @@ Module ModuleMain
             If CCEmailId <> "" Then
                 omsg.BCC = CCEmailId
             End If
-            SplitAttachment = AttachmentFile
-            mViewType = gFormName
 
             If gHTMLPath = "" Then
                 BodyLen = omsg.Body.Length
@@ -1152,7 +1149,7 @@ Module ModuleMain
 
                 ' Places each attachment after the last body character and uses the form name as
                 ' its display name.
-                oAttach = oAttachs.Add(SplitAttachment, , BodyLen + 1, mViewType)
+                oAttach = oAttachs.Add(SplitAttachment, , BodyLen + 1, gFormName)
             Next attachno
 
             omsg.Send()
@@ -1181,12 +1178,6 @@ Module ModuleMain
     ''' </summary>
     <System.ComponentModel.Description("Set n no of attachments file paths separated by comma")> _
     Public Function sendSMTPMAil(ByVal FromEmail As String, ByVal FromEmailName As String, ByVal sendToEmail As String, ByVal sendToName As String, ByVal Subject As String, ByVal Body As String, Optional ByVal AttachmentFile As String = "", Optional ByVal SMTPServerString As String = "", Optional ByVal SMTPServerPort As String = "", Optional ByVal CCEmailID As String = "") As Boolean
-        Dim con_ErrorSending As String
-        Dim lSMTPServer As String
-        Dim lSendToEmail As String
-        Dim lSendToName As String
-        Dim lFromEmailName As String
-        Dim lCCEMail As String
         Dim smtpServer As SmtpClient
         Dim mFromA As System.Net.Mail.MailAddress
         Dim mToA As MailAddress
@@ -1197,18 +1188,13 @@ Module ModuleMain
         Dim attachno As Integer
 
         Try
-            lSMTPServer = SMTPServerString
-            lSendToEmail = sendToEmail
-            lSendToName = sendToName
-            lFromEmailName = FromEmailName
-            lCCEMail = CCEmailID
-            smtpServer = New SmtpClient(lSMTPServer)
-            mFromA = New MailAddress(FromEmail, lFromEmailName)
-            mToA = New MailAddress(lSendToEmail, lSendToName)
+            smtpServer = New SmtpClient(SMTPServerString)
+            mFromA = New MailAddress(FromEmail, FromEmailName)
+            mToA = New MailAddress(sendToEmail, sendToName)
             mMsg = New MailMessage(mFromA, mToA)
 
-            If lCCEMail <> "" Then
-                mMsg.Bcc.Add(lCCEMail)
+            If CCEmailID <> "" Then
+                mMsg.Bcc.Add(CCEmailID)
             End If
 
             mMsg.Subject = Subject
@@ -1232,9 +1218,8 @@ Module ModuleMain
 
         Catch ex As Exception
             ' The error text is also left in gErrMail, as the other senders do.
-            con_ErrorSending = Err.Description
-            gErrMail = con_ErrorSending
-            If InStr(con_ErrorSending, "80080005") > 0 Then
+            gErrMail = Err.Description
+            If InStr(gErrMail, "80080005") > 0 Then
                 FormErrRecover.ShowDialog()
             End If
             Return False

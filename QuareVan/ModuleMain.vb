@@ -20,7 +20,7 @@ Module ModuleMain
     Public gSignedPath As String = "C:\Dallalin\Form16A\Signed"
     Public gWhichForm As String = "Browse"
     Public gPwd, gPDFName As String
-    Public gSign As Boolean = gSign
+    Public gSign As Boolean
     Public gAddPwd As Boolean = False
     Public gDallalinProductSEF As String
     Public gCrystalReportPath As String
@@ -79,7 +79,7 @@ Module ModuleMain
         Dim sPDFGen As New Dallalin_PDFGenerator
         Dim errMsg As String = ""
         Dim objBlobField As CrystalDecisions.CrystalReports.Engine.BlobFieldObject
-        Dim obText_Duplex As CrystalDecisions.CrystalReports.Engine.TextObject
+        Dim TextObj As CrystalDecisions.CrystalReports.Engine.TextObject
         Try
             report.VerifyDatabase()
             ' The template is cached in this module-level field on the first call, so later
@@ -119,22 +119,22 @@ Module ModuleMain
 
                 ' Sections are looked up by index and objects by name, so the template must keep
                 ' these names in these sections or the lookup fails and the export is skipped.
-                obText_Duplex = report.ReportDefinition.Sections(1).ReportObjects("Text10")
+                TextObj = report.ReportDefinition.Sections(1).ReportObjects("Text10")
                 If gIsMarkDuplicate AndAlso Not gIsOriginal Then
-                    obText_Duplex.Text = "Unregistered Version - Duplicate"
+                    TextObj.Text = "Unregistered Version - Duplicate"
                 Else
-                    obText_Duplex.Text = "Unregistered Version"
+                    TextObj.Text = "Unregistered Version"
                 End If
-                obText_Duplex.Color = System.Drawing.Color.Red
+                TextObj.Color = System.Drawing.Color.Red
             ElseIf gIsRegister And gSign Then
-                obText_Duplex = report.ReportDefinition.Sections(1).ReportObjects("Text10")
+                TextObj = report.ReportDefinition.Sections(1).ReportObjects("Text10")
                 If gIsMarkDuplicate AndAlso Not gIsOriginal Then
-                    obText_Duplex.Text = "Digitally Signed - Duplicate"
+                    TextObj.Text = "Digitally Signed - Duplicate"
                 Else
-                    obText_Duplex.Text = "Digitally Signed"
+                    TextObj.Text = "Digitally Signed"
 
                 End If
-                obText_Duplex.Color = System.Drawing.Color.Red
+                TextObj.Color = System.Drawing.Color.Red
 
             End If
             Dim txt_DSCHolder As CrystalDecisions.CrystalReports.Engine.TextObject
@@ -191,34 +191,34 @@ Module ModuleMain
             ' False, these objects stay hidden for later calls on the same report.
             If gSign = False Then
 
-                obText_Duplex = report.ReportDefinition.Sections(1).ReportObjects("Text13")
+                TextObj = report.ReportDefinition.Sections(1).ReportObjects("Text13")
 
-                obText_Duplex.ObjectFormat.EnableSuppress = True
+                TextObj.ObjectFormat.EnableSuppress = True
 
 
-                obText_Duplex = report.ReportDefinition.Sections(1).ReportObjects("Text75")
+                TextObj = report.ReportDefinition.Sections(1).ReportObjects("Text75")
 
-                obText_Duplex.ObjectFormat.EnableSuppress = True
+                TextObj.ObjectFormat.EnableSuppress = True
 
-                obText_Duplex = report.ReportDefinition.Sections(1).ReportObjects("Text76")
+                TextObj = report.ReportDefinition.Sections(1).ReportObjects("Text76")
 
-                obText_Duplex.ObjectFormat.EnableSuppress = True
+                TextObj.ObjectFormat.EnableSuppress = True
 
-                obText_Duplex = report.ReportDefinition.Sections(1).ReportObjects("Text77")
+                TextObj = report.ReportDefinition.Sections(1).ReportObjects("Text77")
 
-                obText_Duplex.ObjectFormat.EnableSuppress = True
+                TextObj.ObjectFormat.EnableSuppress = True
 
-                obText_Duplex = report.ReportDefinition.Sections(1).ReportObjects("Text80")
+                TextObj = report.ReportDefinition.Sections(1).ReportObjects("Text80")
 
-                obText_Duplex.ObjectFormat.EnableSuppress = True
+                TextObj.ObjectFormat.EnableSuppress = True
 
-                obText_Duplex = report.ReportDefinition.Sections(1).ReportObjects("Text81")
+                TextObj = report.ReportDefinition.Sections(1).ReportObjects("Text81")
 
-                obText_Duplex.ObjectFormat.EnableSuppress = True
+                TextObj.ObjectFormat.EnableSuppress = True
 
-                obText_Duplex = report.ReportDefinition.Sections(1).ReportObjects("Text82")
+                TextObj = report.ReportDefinition.Sections(1).ReportObjects("Text82")
 
-                obText_Duplex.ObjectFormat.EnableSuppress = True
+                TextObj.ObjectFormat.EnableSuppress = True
             End If
 
             If sCertNo <> "" Then
@@ -329,12 +329,10 @@ Module ModuleMain
     ''' Only exactly 1 gets no "s". A value of 0 gets "s", as in "0 minutes".
     ''' </summary>
     Public Function AutoS(ByVal Number)
-        Dim sTemp As String
-        sTemp = ""
         If Number = 1 Then
-            AutoS = sTemp
+            AutoS = ""
         Else
-            AutoS = sTemp & "s"
+            AutoS = "s"
         End If
     End Function
     <ComponentModel.Description("Set 'n' no of attachments file paths separated by comma")> Public Function sendMAPImail(ByVal FromEmail As String, ByVal FromEmailName As String, ByVal sendToEmail As String, ByVal sendToName As String, ByVal Subject As String, ByVal Body As String, Optional ByVal AttachmentFile As String = "", Optional ByVal CCEmailId As String = "") As Boolean
@@ -343,9 +341,7 @@ Module ModuleMain
             Dim myAttachment As Outlook.Attachment
             Dim myAttachments As Outlook.Attachments
             Dim myMailMessage As Outlook._MailItem
-            Dim BL As String
-            Dim TL As String
-            Dim TheSubject As String
+            Dim BL As Integer
             OutlookApp = New Outlook.ApplicationClass()
             myMailMessage = OutlookApp.CreateItem(Outlook.OlItemType.olMailItem)
             myMailMessage.Subject = Subject
@@ -364,8 +360,6 @@ Module ModuleMain
                 myMailMessage.BCC = CCEmailId
             End If
 
-            TL = AttachmentFile
-            TheSubject = gFormName
             If gHTMLPath = "" Then
                 BL = myMailMessage.Body.Length()
             Else
@@ -377,7 +371,7 @@ Module ModuleMain
             For Each a As String In Split(AttachmentFile, ",")
                 If a <> "" Then
                     ' Position BL + 1 puts each attachment after the end of the body text.
-                    myAttachment = myAttachments.Add(a, , BL + 1, TheSubject)
+                    myAttachment = myAttachments.Add(a, , BL + 1, gFormName)
                 End If
             Next
             myMailMessage.Send()
@@ -406,18 +400,12 @@ Module ModuleMain
         Dim send_to_address As MailAddress
         Dim MyAttach As Attachment
         Try
-            Dim SMTP, sendToEmailv, sendToNamev, FromEmailNamev, CCEmailIDv As String
-            SMTP = SMTPServerString
-            sendToEmailv = sendToEmail
-            sendToNamev = sendToName
-            FromEmailNamev = FromEmailName
-            CCEmailIDv = CCEmailID
-            MySmtp = New SmtpClient(SMTP)
-            New_mail_address = New MailAddress(FromEmail, FromEmailNamev)
-            send_to_address = New MailAddress(sendToEmailv, sendToNamev)
+            MySmtp = New SmtpClient(SMTPServerString)
+            New_mail_address = New MailAddress(FromEmail, FromEmailName)
+            send_to_address = New MailAddress(sendToEmail, sendToName)
             myMailMessage = New MailMessage(New_mail_address, send_to_address)
-            If Not CCEmailIDv = "" Then
-                myMailMessage.Bcc.Add(CCEmailIDv)
+            If Not CCEmailID = "" Then
+                myMailMessage.Bcc.Add(CCEmailID)
             End If
             myMailMessage.Subject = Subject
             myMailMessage.IsBodyHtml = True
@@ -435,11 +423,9 @@ Module ModuleMain
             MySmtp.Send(myMailMessage)
             Return True
         Catch
-            Dim sEr As String
             ' The error text is also left in gErrMail, as the other senders do.
-            sEr = Err.Description
-            gErrMail = sEr
-            If InStr(sEr, "80080005") > 0 Then
+            gErrMail = Err.Description
+            If InStr(gErrMail, "80080005") > 0 Then
                 FormErrRecover.ShowDialog()
             End If
             Return False
