@@ -133,7 +133,7 @@ Partial Public Class Dallalin_Form16
         End Try
 
     End Sub
-    Private Sub FormPreForm16_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub Dallalin_Form16_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Me.lblVersion.Text = "Version: " & Reflection.Assembly.GetExecutingAssembly().GetName().Version.ToString
         Me.Text = "Configure your Form 16"
         Me.cmbPdfName.SelectedIndex = 3

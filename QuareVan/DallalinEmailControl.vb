@@ -33,7 +33,7 @@ Public Class DallalinEmailControl
             ' Seeds a default options file on first run. Its elements match the columns read below
             ' and written by SaveEmailOptions.
             If Not File.Exists(gOptionsFilePath) Then
-                File.WriteAllText(gOptionsFilePath, "<?xml version=" & Chr(34) & "1.0" & Chr(34) & " encoding=" & Chr(34) & "UTF-8" & Chr(34) & "?><dataroot><EmailOptions><EmailFrom>test@company.example</EmailFrom><EmailFromName>Tester</EmailFromName><Subject>AY:2009-10 (FY:2008-09)</Subject><Body>Dear &lt;Deductee Name&gt;," & Chr(13) & Chr(10) & "Please find attached herewith this form 16A has been signed and certified using a Digital Signature Certificate as specified under section 119 of the Income-tax Act, 1961.(Please refer Circular No.2/2007,dated 21-5-2007)." & Chr(13) & Chr(10) & "Regards," & Chr(13) & Chr(10) & "Accounts Team.</Body><IsBodyHml>0</IsBodyHml><BodyHtmlPath></BodyHtmlPath><IsFromOutlook>1</IsFromOutlook><IsFromSmtp>0</IsFromSmtp><SMTPIP></SMTPIP><SMTPPort></SMTPPort><IsSMTPCredentials>0</IsSMTPCredentials></EmailOptions></dataroot>")
+                File.WriteAllText(gOptionsFilePath, "<?xml version=""1.0"" encoding=""UTF-8""?><dataroot><EmailOptions><EmailFrom>test@company.example</EmailFrom><EmailFromName>Tester</EmailFromName><Subject>AY:2009-10 (FY:2008-09)</Subject><Body>Dear &lt;Deductee Name&gt;," & vbCrLf & "Please find attached herewith this form 16A has been signed and certified using a Digital Signature Certificate as specified under section 119 of the Income-tax Act, 1961.(Please refer Circular No.2/2007,dated 21-5-2007)." & vbCrLf & "Regards," & vbCrLf & "Accounts Team.</Body><IsBodyHml>0</IsBodyHml><BodyHtmlPath></BodyHtmlPath><IsFromOutlook>1</IsFromOutlook><IsFromSmtp>0</IsFromSmtp><SMTPIP></SMTPIP><SMTPPort></SMTPPort><IsSMTPCredentials>0</IsSMTPCredentials></EmailOptions></dataroot>")
             End If
             If ReadXMLToDT(gOptionsFilePath).Tables.Count > 0 Then
                 gdtEmail = ReadXMLToDT(gOptionsFilePath).Tables("EmailOptions")
@@ -141,7 +141,7 @@ LoadCompleted:
     Private Sub CheckBoxLive_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CheckBoxLive.CheckedChanged
         If gIsRegister = False AndAlso CheckBoxLive.Checked = True Then
             CheckBoxLive.Checked = False
-            If MsgBox("You cannot make the system live in an unregistered version." & Chr(13) & Chr(10) _
+            If MsgBox("You cannot make the system live in an unregistered version." & vbCrLf _
                       & "Do you wish to make the register now?", MsgBoxStyle.YesNo Or MsgBoxStyle.Critical) = MsgBoxResult.Yes Then
                 gDallalinRegistrationForm.ShowDialog()
             End If
@@ -157,7 +157,7 @@ LoadCompleted:
     End Sub
 
     Private Sub LinkLabel1_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles LinkLabel1.LinkClicked
-        MsgBox("If you wish to send a BCC Email to an account then write the Email Address here. This can be also used for confirming that every Email has been sent." & Chr(13) & Chr(10) & "Remember: Every Email that is sent will be BCC'd to this Email Account", _
+        MsgBox("If you wish to send a BCC Email to an account then write the Email Address here. This can be also used for confirming that every Email has been sent." & vbCrLf & "Remember: Every Email that is sent will be BCC'd to this Email Account", _
                MsgBoxStyle.Information)
     End Sub
 
@@ -290,8 +290,8 @@ LoadCompleted:
                 ' comma-separated, e.g. "c:\s\1.pdf,c:\x\a.doc,c:\x\b.xls".
                 attachpath = dt.Rows(i)("PDF_Filepath").ToString
                 If Not My.Computer.FileSystem.FileExists(attachpath) Then
-                    MsgBox("Unable to attach file.'" & attachpath & "'" & Chr(13) & Chr(10) & _
-                           " may be deleted/open." & Chr(13) & Chr(10) & "System exiting sending test mail.", MsgBoxStyle.Critical)
+                    MsgBox("Unable to attach file.'" & attachpath & "'" & vbCrLf & _
+                           " may be deleted/open." & vbCrLf & "System exiting sending test mail.", MsgBoxStyle.Critical)
                     Exit Sub
                 End If
                 For Each fileName As String In ListBoxFileNames.Items
@@ -476,7 +476,7 @@ LoadCompleted:
     End Sub
 
     Private Sub llWhatisPwdInSeparateMail_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles llWhatisPwdInSeparateMail.LinkClicked
-        MsgBox("The password will be sent in separate mail. The user would get 2 emails" & Chr(13) & Chr(10) & "(One with the attachment and other with the password but no attachment.)", MsgBoxStyle.Information)
+        MsgBox("The password will be sent in separate mail. The user would get 2 emails" & vbCrLf & "(One with the attachment and other with the password but no attachment.)", MsgBoxStyle.Information)
     End Sub
 
 

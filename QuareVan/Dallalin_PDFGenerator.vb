@@ -75,7 +75,7 @@ Public Class Dallalin_PDFGenerator
     Dim gDTTemp As DataTable
 
 
-    Private Sub UserControl1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub Dallalin_PDFGenerator_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         lblVersion.Text = "Version: " & Reflection.Assembly.GetExecutingAssembly.GetName.Version.ToString
 
@@ -278,8 +278,6 @@ Public Class Dallalin_PDFGenerator
 
     Sub SaveOptions()
 
-        Dim sPanString As String
-        If CheckBoxAddPassword.Checked = False Then sPanString = "" Else sPanString = "PAN"
         If chkConolidate.Checked Then gIsRecordWise = False Else gIsRecordWise = True
 
         UpdateOptions()
@@ -816,7 +814,7 @@ Public Class Dallalin_PDFGenerator
                 gSelectedRecs = dtConsole
             End If
 
-            Dim sCertNoWithoutPrefix As String = ""
+            Dim sIdentifierSuffix As String = ""
 
             ' Starts at iStoppedAt, so a resumed run regenerates the record that was current when
             ' it was cancelled.
@@ -826,7 +824,7 @@ Public Class Dallalin_PDFGenerator
                 'KB : 1.1 - Inclusion of Trace ID to Certificate Number
                 'and to maintain certificate uniqueness as same Certificate Number is generated for PAN not provided.
 
-                sCertNoWithoutPrefix = IIf(Trim(gSelectedRecs.Rows(i).Item("Internal_Identifier").ToString) = "", "", "/" & gSelectedRecs.Rows(i).Item("Internal_Identifier").ToString)
+                sIdentifierSuffix = IIf(Trim(gSelectedRecs.Rows(i).Item("Internal_Identifier").ToString) = "", "", "/" & gSelectedRecs.Rows(i).Item("Internal_Identifier").ToString)
                 ' Incremented for every record, including ones that already carry a certificate
                 ' number or later fail, and kept in the options, which UpdateOptions saves.
                 gLastSNo = gLastSNo + 1
@@ -840,11 +838,11 @@ Public Class Dallalin_PDFGenerator
                         ' With prefix "ABC", section "194C - X", identifier 55, PID 7 and number
                         ' 12, record-wise gives "ABC/194C - X/55/7/12" and consolidated gives
                         ' "ABC/194C - X/55/12"; the full section text is used here.
-                        If gIsRecordWise Then sCertNo = txtNarrateCertNo.Text & "/" & gSelectedRecs.Rows(i).Item("TDS_Section").ToString & sCertNoWithoutPrefix & "/" & gSelectedRecs.Rows(i).Item("PID").ToString & "/" & gLastSNo Else sCertNo = txtNarrateCertNo.Text & "/" & gSelectedRecs.Rows(i).Item("TDS_Section").ToString & sCertNoWithoutPrefix & "/" & gLastSNo
+                        If gIsRecordWise Then sCertNo = txtNarrateCertNo.Text & "/" & gSelectedRecs.Rows(i).Item("TDS_Section").ToString & sIdentifierSuffix & "/" & gSelectedRecs.Rows(i).Item("PID").ToString & "/" & gLastSNo Else sCertNo = txtNarrateCertNo.Text & "/" & gSelectedRecs.Rows(i).Item("TDS_Section").ToString & sIdentifierSuffix & "/" & gLastSNo
                     Else
                         ' Without a prefix only the text before "-" is used: record-wise
                         ' "194C/55/12", consolidated "7/194C/55/12".
-                        If gIsRecordWise Then sCertNo = Trim(Split(gSelectedRecs.Rows(i).Item("TDS_Section").ToString, "-")(0)).ToString & sCertNoWithoutPrefix & "/" & gLastSNo Else sCertNo = gSelectedRecs.Rows(i).Item("PID").ToString & "/" & Trim(Split(gSelectedRecs.Rows(i).Item("TDS_Section").ToString, "-")(0)).ToString & sCertNoWithoutPrefix & "/" & gLastSNo
+                        If gIsRecordWise Then sCertNo = Trim(Split(gSelectedRecs.Rows(i).Item("TDS_Section").ToString, "-")(0)) & sIdentifierSuffix & "/" & gLastSNo Else sCertNo = gSelectedRecs.Rows(i).Item("PID").ToString & "/" & Trim(Split(gSelectedRecs.Rows(i).Item("TDS_Section").ToString, "-")(0)) & sIdentifierSuffix & "/" & gLastSNo
                     End If
 
                 Else
@@ -883,11 +881,11 @@ Public Class Dallalin_PDFGenerator
 
                         ' PID 7, PAN P and identifier 55 give "7_[P]/55.pdf", which the slash
                         ' replacement below turns into "7_[P]_55.pdf".
-                        lPdfFileName = gSelectedRecs.Rows(i).Item("PID").ToString & "_" & pan1 & sCertNoWithoutPrefix & ".pdf"
+                        lPdfFileName = gSelectedRecs.Rows(i).Item("PID").ToString & "_" & pan1 & sIdentifierSuffix & ".pdf"
 
                     Case Else
 
-                        lPdfFileName = gSelectedRecs.Rows(i).Item("PID").ToString & "_" & pan1 & sCertNoWithoutPrefix & ".pdf"
+                        lPdfFileName = gSelectedRecs.Rows(i).Item("PID").ToString & "_" & pan1 & sIdentifierSuffix & ".pdf"
 
                 End Select
 
