@@ -73,15 +73,6 @@ Partial Public Class Dallalin_Form16
         gIsShareData = CheckBoxSharedata.Checked
         gIsShowBranding = CheckBoxAllowMITRBranding.Checked
 
-        ' DoWork runs on a thread-pool thread, so this stores the worker thread, not the UI
-        ' thread.
-        Try
-            'Save current theard
-            thrCreateForm16 = System.Threading.Thread.CurrentThread
-        Catch ex2 As Exception
-            MsgBox("Error while getting current thread at formpreform16. Error:" + ex2.Message)
-        End Try
-
         Try
             ' The log is created here but never truncated; each created certificate appends a line
             ' to it. If it cannot be created, the run stops before any report is loaded.

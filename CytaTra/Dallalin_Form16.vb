@@ -130,7 +130,6 @@ Partial Public Class Dallalin_Form16
 
     Dim dt As DataTable
     Dim PassStr As String
-    Private thrCreateForm16 As System.Threading.Thread
     ' Closed while the confirm box of Cancel is open; the worker waits on it before each record or batch.
     Private pauseCreating As New System.Threading.ManualResetEvent(True)
 

@@ -2,7 +2,6 @@ Imports System.IO
 Imports System.Threading
 
 Public Class FormProcess
-    Dim thrCreateForm16 As Thread
     ' Closed while the confirm box of Cancel is open; the worker waits on it before each employee.
     Dim pauseSending As New ManualResetEvent(True)
     Dim IDCheck As String = ""
@@ -11,7 +10,7 @@ Public Class FormProcess
     Dim gIsSMTPCred As Boolean = False
 
 
-    Friend obj As New DallalinEmailControl
+    Friend emailControl As New DallalinEmailControl
     Private Sub btnStart_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnStart.Click
         btnStart.Enabled = False
         ProgressBar1.Style = ProgressBarStyle.Continuous
@@ -55,9 +54,6 @@ Public Class FormProcess
     End Sub
     Private Sub BackgroundWorker1_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker1.DoWork
 
-        ' Keeps the worker's own thread; the Cancel button pauses the loop through pauseSending
-        ' while the confirmation prompt is open.
-        thrCreateForm16 = Thread.CurrentThread
         Control.CheckForIllegalCrossThreadCalls = False
         Dim dtSelected As New DataTable
         Dim i As Integer
@@ -93,10 +89,10 @@ Public Class FormProcess
                     Exit Sub
                 End If
                 ' Extra attachments are joined with commas, for example "c:\a.pdf,c:\b.doc".
-                For Each strTemp In obj.ListBoxFileNames.Items
+                For Each strTemp In emailControl.ListBoxFileNames.Items
                     gAttachmentFile = gAttachmentFile & "," & strTemp
                 Next
-                strTemp = obj.Get_Dynamic_Files(dtSelected.Rows(i)("EmpCode").ToString, dtSelected.Rows(i)("PAN").ToString)
+                strTemp = emailControl.Get_Dynamic_Files(dtSelected.Rows(i)("EmpCode").ToString, dtSelected.Rows(i)("PAN").ToString)
                 If strTemp <> "" Then
                     ' The dynamic-file result is appended as returned, with no comma added here.
                     gAttachmentFile = gAttachmentFile & strTemp
@@ -115,9 +111,9 @@ Public Class FormProcess
 
                 gBody = Replace(Trim(strBody), "<Employee Name>", dtSelected.Rows(i)("EmpName").ToString)
                 ' The password inserted for "<Password>" is the employee's PAN.
-                If obj.rbSendWithInMail.Checked And obj.ChkSendPassword.Checked Then
+                If emailControl.rbSendWithInMail.Checked And emailControl.ChkSendPassword.Checked Then
                     gBody = gBody & _
-                                    Replace(Replace(obj.txtPwdBody.Text, "<Form Name>", gFormName), "<Password>", dtSelected.Rows(i)("PAN").ToString)
+                                    Replace(Replace(emailControl.txtPwdBody.Text, "<Form Name>", gFormName), "<Password>", dtSelected.Rows(i)("PAN").ToString)
                 End If
 
                 If gIsRegister Then
@@ -136,38 +132,38 @@ Public Class FormProcess
 
                     IsSent = sendMAPImail(gFromEmailAddress, gFromEmailName, gFrom,
                                            dtSelected.Rows(i)("EmpName").ToString, gSubject,
-                                          gBody, gAttachmentFile, obj.txtCCAddress.Text)
+                                          gBody, gAttachmentFile, emailControl.txtCCAddress.Text)
                 ElseIf gIsFromSmtp Then
 
-                    If obj.CheckBoxSMPTPServerCredentials.Checked = False Then
+                    If emailControl.CheckBoxSMPTPServerCredentials.Checked = False Then
 
                         IsSent = sendSMTPMAil(gFromEmailAddress, gFromEmailName, gFrom,
                                dtSelected.Rows(i)("EmpName").ToString, gSubject, gBody,
-                               gAttachmentFile, Trim(obj.TxtIP.Text), Trim(obj.TxtPort.Text),
-                               obj.txtCCAddress.Text)
+                               gAttachmentFile, Trim(emailControl.TxtIP.Text), Trim(emailControl.TxtPort.Text),
+                               emailControl.txtCCAddress.Text)
                     Else
                         ' This credentialed path takes its subject from TxtEmailSubject rather
                         ' than gSubject.
                         IsSent = SendMailOneAttachment(gFromEmailAddress, gFromEmailName, gFrom,
-                               dtSelected.Rows(i)("EmpName").ToString, obj.TxtEmailSubject.Text, gBody,
-                                gAttachmentFile, Trim(obj.TxtIP.Text), Trim(obj.TxtPort.Text),
-                                obj.txtCCAddress.Text)
+                               dtSelected.Rows(i)("EmpName").ToString, emailControl.TxtEmailSubject.Text, gBody,
+                                gAttachmentFile, Trim(emailControl.TxtIP.Text), Trim(emailControl.TxtPort.Text),
+                                emailControl.txtCCAddress.Text)
                     End If
                 End If
                 ' The password mail carries no attachment, and the employee counts as sent only
                 ' when both mails went out.
-                If obj.rbSendInSeparateMail.Checked And obj.ChkSendPassword.Checked Then
-                    gBody = Replace(Replace(obj.txtPwdBody.Text, "<Form Name>", gFormName), "<Password>", _
+                If emailControl.rbSendInSeparateMail.Checked And emailControl.ChkSendPassword.Checked Then
+                    gBody = Replace(Replace(emailControl.txtPwdBody.Text, "<Form Name>", gFormName), "<Password>", _
                                     dtSelected.Rows(i)("PAN").ToString)
-                    If obj.rbMSOutlook.Checked Then
-                        IsSent = sendMAPImail(gFromEmailAddress, gFromEmailName, gFrom, dtSelected.Rows(i)("EmpName").ToString, obj.txtPwdSubject.Text, _
-                                             gBody, "", obj.txtCCAddress.Text) And IsSent
-                    ElseIf obj.CheckBoxSMPTPServerCredentials.Checked = False Then
-                        IsSent = sendSMTPMAil(gFromEmailAddress, gFromEmailName, gFrom, dtSelected.Rows(i)("EmpName").ToString, obj.txtPwdSubject.Text, _
-                                             gBody, "", Trim(obj.TxtIP.Text), Trim(obj.TxtPort.Text), obj.txtCCAddress.Text) And IsSent
+                    If emailControl.rbMSOutlook.Checked Then
+                        IsSent = sendMAPImail(gFromEmailAddress, gFromEmailName, gFrom, dtSelected.Rows(i)("EmpName").ToString, emailControl.txtPwdSubject.Text, _
+                                             gBody, "", emailControl.txtCCAddress.Text) And IsSent
+                    ElseIf emailControl.CheckBoxSMPTPServerCredentials.Checked = False Then
+                        IsSent = sendSMTPMAil(gFromEmailAddress, gFromEmailName, gFrom, dtSelected.Rows(i)("EmpName").ToString, emailControl.txtPwdSubject.Text, _
+                                             gBody, "", Trim(emailControl.TxtIP.Text), Trim(emailControl.TxtPort.Text), emailControl.txtCCAddress.Text) And IsSent
                     Else
-                        IsSent = SendMailOneAttachment(gFromEmailAddress, gFromEmailName, gFrom, dtSelected.Rows(i)("EmpName").ToString, obj.txtPwdSubject.Text, _
-                                             gBody, "", Trim(obj.TxtIP.Text), Trim(obj.TxtPort.Text), obj.txtCCAddress.Text) And IsSent
+                        IsSent = SendMailOneAttachment(gFromEmailAddress, gFromEmailName, gFrom, dtSelected.Rows(i)("EmpName").ToString, emailControl.txtPwdSubject.Text, _
+                                             gBody, "", Trim(emailControl.TxtIP.Text), Trim(emailControl.TxtPort.Text), emailControl.txtCCAddress.Text) And IsSent
                     End If
 
                 End If

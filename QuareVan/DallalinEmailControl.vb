@@ -14,7 +14,7 @@ Public Class DallalinEmailControl
 
 #Region " Variables & Property"
 
-    Dim obj As New DataSetHelper
+    Dim dshHelper As New DataSetHelper
     Private Sub DallalinEmailControl_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' A table handed in through Dallalin_OutputTable before Load is emptied here, both rows and
         ' columns.
@@ -223,9 +223,7 @@ LoadCompleted:
             Return
         End If
 
-        ' The button flags add to 3, which is YesNoCancel, so Yes, No and Cancel are the results
-        ' handled below.
-        Dim i As MsgBoxResult = MsgBox("Do you want to save the changes and start sending  certificate(s)?", MsgBoxStyle.Question + MsgBoxStyle.OkCancel + MsgBoxStyle.AbortRetryIgnore + MsgBoxStyle.Critical)
+        Dim i As MsgBoxResult = MsgBox("Do you want to save the changes and start sending  certificate(s)?", MsgBoxStyle.Question + MsgBoxStyle.YesNoCancel + MsgBoxStyle.Critical)
         If i = MsgBoxResult.Yes Then
             If TextFileHTML.Text <> "" Then
                 gBody = My.Computer.FileSystem.ReadAllText(TextFileHTML.Text)
@@ -252,7 +250,7 @@ LoadCompleted:
         If gStartMailing = True Then
             gIsFromOutLook = rbMSOutlook.Checked
             gIsFromSmtp = rbSMTP.Checked
-            FormProcess.obj = Me
+            FormProcess.emailControl = Me
             FormProcess.ShowDialog()
         End If
         
@@ -280,7 +278,7 @@ LoadCompleted:
             ' When not record-wise, the rows come from SelectGroupByInto with the column list
             ' given here. Otherwise the supplied table is used as it is.
             If gIsRecordWise = False Then
-                dt = obj.SelectGroupByInto("DeducteeList", gDeducteeDetails, "PID,Deductee_PAN,Internal_Identifier,Deductee_Name," & _
+                dt = dshHelper.SelectGroupByInto("DeducteeList", gDeducteeDetails, "PID,Deductee_PAN,Internal_Identifier,Deductee_Name," & _
                                                "TDS_Section,Certificate_Number,PDF_Filepath", "", "Internal_Identifier")
             Else
                 dt = gDeducteeDetails
@@ -458,7 +456,7 @@ LoadCompleted:
 
 #End Region
 
-#Region "Start of Code after adding extra tab and edits"
+#Region " Server and Attachment Fields "
 
     Private Sub TxtIP_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles TxtIP.KeyPress
         Dim allowed As String = "0123456789."

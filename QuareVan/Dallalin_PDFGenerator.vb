@@ -68,7 +68,6 @@ Public Class Dallalin_PDFGenerator
     Dim sNarrateCertNo As String = ""
     Dim PassStr As String
 
-    Dim thrCreateForm16 As System.Threading.Thread
     ' Closed while the confirm box of Cancel is open; the worker waits on it before each record.
     Dim pauseCreating As New System.Threading.ManualResetEvent(True)
     Public gCrystalReportPath As String
@@ -721,8 +720,6 @@ Public Class Dallalin_PDFGenerator
             sText += vbCrLf & "Pan" + vbTab + "Name" + vbTab + "Date & Time"
             sText += vbCrLf & "------------------------------------------------------------------------"
             Log_Entry(sText)
-            ' The worker thread is kept; the Cancel button pauses the worker through pauseCreating.
-            thrCreateForm16 = System.Threading.Thread.CurrentThread
 
             Me.Invoke(Sub() dgvProcess.Rows(2).Cells(1).Value = Format(Date.Now, "hh:mm:ss tt"))
             ' Setting Maximum to 0 first also forces Value down to 0, resetting the bar before the

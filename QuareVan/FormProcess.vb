@@ -16,11 +16,10 @@ Public Class FormProcess
             BackgroundWorker1.RunWorkerAsync()
         End If
     End Sub
-    Dim thrCreateForm16 As Thread
     ' Closed while the confirm box of Cancel is open; the worker waits on it before each payee.
     Dim pauseSending As New ManualResetEvent(True)
     ' The e-mail control that opened this dialog, with the user's mailing settings.
-    Friend obj As New DallalinEmailControl
+    Friend emailControl As New DallalinEmailControl
 
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
         If BackgroundWorker1.IsBusy = True Then
@@ -51,8 +50,6 @@ Public Class FormProcess
     Dim gSMTPPort As String = ""
     Dim gIsSMTPCred As Boolean = False
     Private Sub BackgroundWorker1_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker1.DoWork
-        ' The worker's thread; the Cancel button pauses the loop through pauseSending.
-        thrCreateForm16 = Threading.Thread.CurrentThread
         ' The loop sets ProgressBar1 and lblStatus through Invoke, and reads the e-mail control's
         ' settings, which do not change while it runs.
         Control.CheckForIllegalCrossThreadCalls = False
@@ -61,9 +58,7 @@ Public Class FormProcess
         Dim ErrMSg As String = ""
         Dim pFilePath, Body As String
         pFilePath = gSignedPath
-        Dim sc As DallalinEmailControl
         Dim sToAddress As String = ""
-        sc = obj
         If gDeducteeDetails Is Nothing Then Exit Sub
         dtDeductee = gDeducteeDetails
         Dim dtFilter As DataTable
@@ -88,10 +83,10 @@ Public Class FormProcess
                             ' A first column named PID is matched as an unquoted number (PID=12);
                             ' any other column is matched as quoted text
                             ' (Internal_Identifier='A1'). Either way the value is this payee's own.
-                            If dtPDF.Columns(0).ColumnName.ToString = "PID" Then
-                                strFilter = dtPDF.Columns(0).ColumnName.ToString & "=" & dtDeductee.Rows(ctr).Item(dtPDF.Columns(0).ColumnName) & ""
+                            If dtPDF.Columns(0).ColumnName = "PID" Then
+                                strFilter = dtPDF.Columns(0).ColumnName & "=" & dtDeductee.Rows(ctr).Item(dtPDF.Columns(0).ColumnName) & ""
                             Else
-                                strFilter = dtPDF.Columns(0).ColumnName.ToString & "='" & dtDeductee.Rows(ctr).Item(dtPDF.Columns(0).ColumnName) & "'"
+                                strFilter = dtPDF.Columns(0).ColumnName & "='" & dtDeductee.Rows(ctr).Item(dtPDF.Columns(0).ColumnName) & "'"
                             End If
                             dtr = dtPDF.Select(strFilter)
                             ' The path is read from the fourth column of the first match. If
@@ -112,7 +107,7 @@ Public Class FormProcess
                     End If
                     ' Senders get one comma-separated list with the certificate first and the
                     ' extra attachments after it.
-                    For Each item As String In sc.ListBoxFileNames.Items
+                    For Each item As String In emailControl.ListBoxFileNames.Items
                         pFilePath = pFilePath & "," & item
                     Next
 
@@ -127,8 +122,8 @@ Public Class FormProcess
                     ' The name is filled in from the Body copy (the options' body or the HTML file),
                     ' so one payee's name never carries into the next mail.
                     gBody = Replace(Trim(Body), "<Deductee Name>", dtDeductee.Rows(ctr).Item("Deductee_Name").ToString)
-                    If sc.rbSendWithInMail.Checked = True And sc.ChkSendPassword.Checked = True Then
-                        gBody = gBody & Replace(Replace(sc.txtPwdBody.Text, "<Form Name>", gFormName), "<Password>", dtDeductee.Rows(ctr).Item("Deductee_PAN").ToString)
+                    If emailControl.rbSendWithInMail.Checked = True And emailControl.ChkSendPassword.Checked = True Then
+                        gBody = gBody & Replace(Replace(emailControl.txtPwdBody.Text, "<Form Name>", gFormName), "<Password>", dtDeductee.Rows(ctr).Item("Deductee_PAN").ToString)
                     End If
                     If gIsRegister = True Then
                         sToAddress = dtDeductee.Rows(ctr).Item("Email").ToString
@@ -146,26 +141,26 @@ Public Class FormProcess
                     ' When neither flag is set, nothing is sent, resultMail stays False and the
                     ' row is recorded as Failed.
                     If gIsFromOutLook = True And gIsFromSmtp = False Then
-                        resultMail = sendMAPImail(gFromEmailAddress, gFromEmailName, sToAddress, dtDeductee.Rows(ctr).Item("Deductee_Name").ToString, gSubject, gBody, pFilePath, sc.txtCCAddress.Text)
+                        resultMail = sendMAPImail(gFromEmailAddress, gFromEmailName, sToAddress, dtDeductee.Rows(ctr).Item("Deductee_Name").ToString, gSubject, gBody, pFilePath, emailControl.txtCCAddress.Text)
                     ElseIf gIsFromSmtp = True Then
-                        If sc.CheckBoxSMPTPServerCredentials.Checked = False Then
+                        If emailControl.CheckBoxSMPTPServerCredentials.Checked = False Then
 
-                            resultMail = sendSMTPMAil(gFromEmailAddress, gFromEmailName, sToAddress, dtDeductee.Rows(ctr).Item("Deductee_Name").ToString, gSubject, gBody, pFilePath, Trim(sc.TxtIP.Text), Trim(sc.TxtPort.Text), sc.txtCCAddress.Text)
+                            resultMail = sendSMTPMAil(gFromEmailAddress, gFromEmailName, sToAddress, dtDeductee.Rows(ctr).Item("Deductee_Name").ToString, gSubject, gBody, pFilePath, Trim(emailControl.TxtIP.Text), Trim(emailControl.TxtPort.Text), emailControl.txtCCAddress.Text)
                         Else
-                            resultMail = SendMailOneAttachment(gFromEmailAddress, gFromEmailName, sToAddress, dtDeductee.Rows(ctr).Item("Deductee_Name").ToString, sc.TxtEmailSubject.Text, gBody, pFilePath, Trim(sc.TxtIP.Text), Trim(sc.TxtPort.Text), sc.txtCCAddress.Text)
+                            resultMail = SendMailOneAttachment(gFromEmailAddress, gFromEmailName, sToAddress, dtDeductee.Rows(ctr).Item("Deductee_Name").ToString, emailControl.TxtEmailSubject.Text, gBody, pFilePath, Trim(emailControl.TxtIP.Text), Trim(emailControl.TxtPort.Text), emailControl.txtCCAddress.Text)
                         End If
                     End If
                     ' The password mail carries no attachment, and the payee counts as sent only when
                     ' both mails went out.
-                    If sc.rbSendInSeparateMail.Checked = True And sc.ChkSendPassword.Checked = True Then
-                        gBody = Replace(Replace(sc.txtPwdBody.Text, "<Form Name>", gFormName), "<Password>", dtDeductee.Rows(ctr).Item("Deductee_PAN").ToString)
-                        If sc.rbMSOutlook.Checked Then
-                            resultMail = sendMAPImail(gFromEmailAddress, gFromEmailName, sToAddress, dtDeductee.Rows(ctr).Item("Deductee_Name").ToString, sc.txtPwdSubject.Text, gBody, "", sc.txtCCAddress.Text) And resultMail
+                    If emailControl.rbSendInSeparateMail.Checked = True And emailControl.ChkSendPassword.Checked = True Then
+                        gBody = Replace(Replace(emailControl.txtPwdBody.Text, "<Form Name>", gFormName), "<Password>", dtDeductee.Rows(ctr).Item("Deductee_PAN").ToString)
+                        If emailControl.rbMSOutlook.Checked Then
+                            resultMail = sendMAPImail(gFromEmailAddress, gFromEmailName, sToAddress, dtDeductee.Rows(ctr).Item("Deductee_Name").ToString, emailControl.txtPwdSubject.Text, gBody, "", emailControl.txtCCAddress.Text) And resultMail
                         Else
-                            If sc.CheckBoxSMPTPServerCredentials.Checked = False Then
-                                resultMail = sendSMTPMAil(gFromEmailAddress, gFromEmailName, sToAddress, dtDeductee.Rows(ctr).Item("Deductee_Name").ToString, sc.txtPwdSubject.Text, gBody, "", Trim(sc.TxtIP.Text), Trim(sc.TxtPort.Text), sc.txtCCAddress.Text) And resultMail
+                            If emailControl.CheckBoxSMPTPServerCredentials.Checked = False Then
+                                resultMail = sendSMTPMAil(gFromEmailAddress, gFromEmailName, sToAddress, dtDeductee.Rows(ctr).Item("Deductee_Name").ToString, emailControl.txtPwdSubject.Text, gBody, "", Trim(emailControl.TxtIP.Text), Trim(emailControl.TxtPort.Text), emailControl.txtCCAddress.Text) And resultMail
                             Else
-                                resultMail = SendMailOneAttachment(gFromEmailAddress, gFromEmailName, sToAddress, dtDeductee.Rows(ctr).Item("Deductee_Name").ToString, sc.txtPwdSubject.Text, gBody, "", Trim(sc.TxtIP.Text), Trim(sc.TxtPort.Text), sc.txtCCAddress.Text) And resultMail
+                                resultMail = SendMailOneAttachment(gFromEmailAddress, gFromEmailName, sToAddress, dtDeductee.Rows(ctr).Item("Deductee_Name").ToString, emailControl.txtPwdSubject.Text, gBody, "", Trim(emailControl.TxtIP.Text), Trim(emailControl.TxtPort.Text), emailControl.txtCCAddress.Text) And resultMail
                             End If
                         End If
                     End If
