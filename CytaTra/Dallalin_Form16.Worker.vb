@@ -46,7 +46,7 @@ Partial Public Class Dallalin_Form16
         Dim ex As Exception
         Dim subreport As CrystalDecisions.CrystalReports.Engine.ReportDocument
 
-        '1. Create temp file path
+        'Create temp file path
         Try
             ' GetTempPath ends with a backslash, so the file name is appended directly. The
             ' decrypted template is written to this path and deleted after the run.
@@ -136,7 +136,7 @@ Partial Public Class Dallalin_Form16
         Me.Invoke(Sub() dgvProcess.Rows(1).Cells(1).Value = "")   'Total F16CAA
         Application.DoEvents()
         dtEndTime = Now
-        '2. Load Template in temp folder
+        'Load Template in temp folder
         Me.Invoke(Sub() lblStatus.Text = "Loading Form16 ...")
         Try
             report = New CrystalDecisions.CrystalReports.Engine.ReportDocument
@@ -152,9 +152,9 @@ Partial Public Class Dallalin_Form16
             Exit Sub
         End Try
 
-        '3. Set New database path to the new report 
+        'Set New database path to the new report 
         Try
-            '5.1 Change main rpt db path
+            'Change main rpt db path
             For Each connection In report.DataSourceConnections
                 ' Every connection in the main report and in each subreport is pointed at
                 ' gFileDataPath, so the template works against whichever data file is open. The
@@ -162,7 +162,7 @@ Partial Public Class Dallalin_Form16
                 report.DataSourceConnections.Item(connection.ServerName, connection.DatabaseName).SetConnection("", gFileDataPath, "", gDBPwd)
             Next
 
-            '5.2 Change sub rpt db path
+            'Change sub rpt db path
             For Each subreport In report.Subreports
                 For Each connection In subreport.DataSourceConnections
                     subreport.DataSourceConnections.Item(connection.ServerName, connection.DatabaseName).SetConnection("", gFileDataPath, "", gDBPwd)
@@ -307,7 +307,7 @@ Partial Public Class Dallalin_Form16
                     If sMSG = "" Then 'message is blank means Form16 is successfully created
                         sRptCount = sRptCount + 1
 
-                        '8. Applying Password to Form16
+                        'Applying Password to Form16
                         'sign file here (input file, output file, password)
                         If gSign Then     'Sign form16 only if gSign is true
                             If CheckBoxAddPassword.Checked Then
@@ -391,10 +391,10 @@ nextrec:
             report.Dispose()
             If System.IO.File.Exists(sTempFilePath) Then System.IO.File.Delete(sTempFilePath)
 
-            '6. Display time required to create Form16 in Minutes
+            'Display time required to create Form16 in Minutes
             dtCurrentTime = Now
             dSeconds = DateDiff(DateInterval.Second, dtStartTime, dtCurrentTime)
-            dIntervalInSeconds = Val(dSeconds.ToString)
+            dIntervalInSeconds = dSeconds
 
             ' Any skipped, excluded or failed record makes the counts differ.
             If sRptCount <> gSelectedRecs.Rows.Count Then
@@ -672,10 +672,10 @@ getrecount:
         report.Dispose()
         If System.IO.File.Exists(sTempFilePath) Then System.IO.File.Delete(sTempFilePath)
 
-        '6. Display time required to create Form16 in Minutes
+        'Display time required to create Form16 in Minutes
         dtCurrentTime = Now
         dSeconds = DateDiff(DateInterval.Second, dtStartTime, dtCurrentTime)
-        dIntervalInSeconds = Val(dSeconds.ToString)
+        dIntervalInSeconds = dSeconds
         If (MsgBox("Finished generating forms. Time taken " & SecondsToText(dIntervalInSeconds) & ". Click 'Yes' to open the Form16 folder.", MsgBoxStyle.Information Or MsgBoxStyle.YesNo) = MsgBoxResult.Yes) Then
             If gSign = True Then           'if sign is true show signed folder else show unsigned folder
                 System.Diagnostics.Process.Start(gSignedPath)

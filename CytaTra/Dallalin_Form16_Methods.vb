@@ -57,11 +57,9 @@ Partial Public Class Dallalin_Form16
 
     End Sub
     Public Sub SaveOptions()
-        Dim tbl As New DataTable
+        Dim tbl As DataTable
 
         tbl = gOptionsDt
-        Dim chk20 As Boolean = False
-        Dim chkStartD As String = ""
 
 
         Try
@@ -76,13 +74,6 @@ Partial Public Class Dallalin_Form16
                 CheckS10.Checked = False
             End If
 
-
-            If rbAnAnnexure.Checked = True Then
-                chk20 = True
-            End If
-            If rbAnnxAsTable.Checked = True Then
-                chk20 = False
-            End If
 
             For Each r As DataRow In tbl.Rows
                 r.Item("Covering_Page_Text") = Me.TxtCoveringText.Text
@@ -350,7 +341,6 @@ Partial Public Class Dallalin_Form16
 
     Public Function Cert() As TElX509Certificate
         Dim result As TElX509Certificate
-        Dim ValidFrom As Date
 
 
         result = Nothing
@@ -367,11 +357,11 @@ Partial Public Class Dallalin_Form16
 
                     Select Case Fmt
 
-                        Case 1 'DER
+                        Case TSBCertFileFormat.cfDER
                             result.LoadFromStream(Stream, 0)
-                        Case 2 'PEM
+                        Case TSBCertFileFormat.cfPEM
                             result.LoadFromStreamPEM(Stream, tbCertPassword.Text, 0)
-                        Case 3 'PFX
+                        Case TSBCertFileFormat.cfPFX
                             result.LoadFromStreamPFX(Stream, tbCertPassword.Text, 0)
                         Case Else
                             MessageBox.Show("Failed to load certificate", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -398,7 +388,6 @@ Partial Public Class Dallalin_Form16
             theCert = SystemStore.Certificates(DGCertList.CurrentCell.RowIndex)
 
             If Not theCert Is Nothing Then
-                ValidFrom = theCert.ValidFrom
                 gCertValidTo = theCert.ValidTo
                 Dim subName As TName = theCert.SubjectName
                 gDSCHolder = subName.CommonName.ToString
@@ -465,7 +454,7 @@ Partial Public Class Dallalin_Form16
 
     Public Sub SetEncryptionHandler(ByVal Document1 As TElPDFDocument, ByVal password As String)
         Try
-            Dim Handler As TElPDFSecurityHandler = New TElPDFSecurityHandler
+            Dim Handler As TElPDFSecurityHandler
             Dim PwdHandler As TElPDFPasswordSecurityHandler
             Dim Algorithm As Integer
             Dim KeyBits As Integer

@@ -597,12 +597,11 @@ Public Class Dallalin_PDFGenerator
             Dim algorithm As Integer = 28673
             Dim keyBits As Integer = 128
 
-            Dim Handler As TElPDFSecurityHandler = New TElPDFSecurityHandler()
+            Dim Handler As TElPDFSecurityHandler
             Dim pkHandler As TElPDFPasswordSecurityHandler = New TElPDFPasswordSecurityHandler()
 
             ' From here Handler and pkHandler refer to the same object, so settings made through
-            ' either apply to the document's encryption handler; the object created on the line
-            ' above is dropped.
+            ' either apply to the document's encryption handler.
             Handler = pkHandler
             Document1.EncryptionHandler = Handler
 
