@@ -172,7 +172,6 @@ Partial Public Class Dallalin_Form16
         SonSigner = RadioButtonS.Checked
         If RadioButtonD.Checked = True Then SignerSonDaughter = "daughter "
         Dim i As Integer = 10
-        Dim j As Integer
         ButtonNext.Enabled = True : ButtonBack.Enabled = True
         ' Back is disabled on the first stage.
         If groupStage > 1 Then : ButtonBack.Enabled = True

@@ -4,7 +4,6 @@ Imports System.ComponentModel
 Imports DallalinUtilsLibrary
 Imports Outlook = Microsoft.Office.Interop.Outlook
 Imports System.Runtime.InteropServices
-Imports SecureBlackbox.PDF
 Imports System.Security.Cryptography.X509Certificates
 
 

@@ -8,9 +8,6 @@ Imports System.Data.OleDb
 
 
 Imports System.Threading
-Imports SecureBlackbox
-Imports SecureBlackbox.Base
-Imports SecureBlackbox.PKI
 Imports System.IO
 Imports CrystalDecisions.CrystalReports.Engine
 Imports CrystalDecisions.Shared

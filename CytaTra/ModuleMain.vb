@@ -214,7 +214,6 @@ Module ModuleMain
     Public Function GenerateForm16(ByVal EmpCode As String, ByVal sPdfPath As String) As String
 
         Dim ErrMsg As String = ""
-        Dim sTempFile As String = ""
 
         Dim i As Integer
         i = 0
@@ -449,7 +448,6 @@ Module ModuleMain
     Public Function GenerateForm16_Turbo(ByVal DS_Dts As DataSet, ByVal sPdfPath As String) As String
 
         Dim ErrMsg As String = ""
-        Dim sTempFile As String = ""
 
         Dim i As Integer
         i = 0
@@ -638,17 +636,7 @@ SendToir:
     ''' <remarks></remarks>
     Function CreatemyITreturnLink(ByVal EmpCode As String, _
                     ByVal sMTRPart As String, Optional ByRef sLink As String = "") As Boolean
-        Dim LoopRowCount As Integer = 0
-
-        Dim sLocationsLink As String
-        Dim ErrMsg As String = ""
-
-        Dim sEmplPwd As String = ""
         Dim sMTR As String
-        Dim sZGMTR As String
-        Dim sDeduct8A As String = ""
-
-        Dim LogMsgString As String = ""
 
         Try
             ' The payload is sMTRPart, gDeductorString and AYear, followed by ^. ASCII encoding
@@ -661,8 +649,7 @@ SendToir:
             data = Text.Encoding.ASCII.GetBytes(sMTR)
             ' RID carries the trimmed TAN, and Input carries the Base64 payload.
             Base64Str = "?RID=" & Trim(gTAN) & "&Input=" & Convert.ToBase64String(data)
-            sZGMTR = "http://www.efile-portal.example/Default.aspx" & Base64Str
-            sLink = sZGMTR
+            sLink = "http://www.efile-portal.example/Default.aspx" & Base64Str
             Return True
         Catch ex As Exception
             MsgBox("Error While Creating Link CreatemyITreturnLink() For Employee ='" & EmpCode & "' Error:" & ex.Message, vbCritical + vbOKOnly)

@@ -10,9 +10,6 @@ Imports Microsoft.Win32
 
 Imports System.Net
 Imports System.Text
-Imports SecureBlackbox
-Imports SecureBlackbox.PDF
-Imports SecureBlackbox.PKI
 Imports System.Text.Encoding
 
 
@@ -206,7 +203,6 @@ Module ModuleMain
     Function GenerateForm16(ByVal EmpCode As String, ByVal sPdfPath As String) As String
         Dim sExportMsg As String = ""
         Dim sSop As String = ""
-        Dim iTmpCol As Integer = 0
         Dim reportTXTobject As CrystalDecisions.CrystalReports.Engine.TextObject
         Dim LogoBox As CrystalDecisions.CrystalReports.Engine.BoxObject
         Dim NODSE_4 As CrystalDecisions.CrystalReports.Engine.FieldObject
@@ -403,11 +399,8 @@ Module ModuleMain
     ''' </summary>
     Function CreatemyITreturnLink(ByVal EmpCode As String, ByVal sMTRPart As String, Optional ByRef sLink As String = "") As Boolean
         Dim kEncoding As Text.Encoding = Encoding.ASCII
-        Dim iTmpCol As Integer = 0
-        Dim myToken As String = ""
         Dim InputStr As String = ""
         Dim sMTRData As String = ""
-        Dim sMTRLink As String = ""
 
         Try
             InputStr = sMTRPart & gDeductorString & AYear & "^"
@@ -419,8 +412,7 @@ Module ModuleMain
             ' RID takes the TAN with surrounding spaces trimmed.
             sMTRData = "?RID=" & Trim(gTAN) & "&Input=" & System.Convert.ToBase64String(NewData)
 
-            sMTRLink = "http://www.efile.example/Default.aspx" & sMTRData
-            sLink = sMTRLink
+            sLink = "http://www.efile.example/Default.aspx" & sMTRData
 
             CreatemyITreturnLink = True
         Catch ex As Exception

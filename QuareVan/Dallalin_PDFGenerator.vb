@@ -2,8 +2,6 @@ Imports SBUtils
 Imports System
 Imports System.IO
 Imports SBPDF
-Imports SBPublicKey
-Imports SBPKCS12
 Imports SBX509
 Imports SBWinCertStorage
 Imports SBPDFSecurity

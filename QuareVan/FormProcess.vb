@@ -61,7 +61,6 @@ Public Class FormProcess
         Dim sToAddress As String = ""
         If gDeducteeDetails Is Nothing Then Exit Sub
         dtDeductee = gDeducteeDetails
-        Dim dtFilter As DataTable
         CreateUpdateTable()
         ' With no usable options, no mail is attempted.
         If Email_Options() = False Then Exit Sub

@@ -3,8 +3,6 @@ Imports System.IO
 Imports System.Data
 Imports System.Data.OleDb
 Imports System.Security.Cryptography
-Imports SecureBlackbox.PDF
-Imports SecureBlackbox
 Imports CrystalDecisions.Shared
 Imports System.Math
 Imports CrystalDecisions.CrystalReports.Engine
