@@ -58,11 +58,10 @@ Public Class FormProcess
         Dim dtSelected As New DataTable
         Dim i As Integer
         Dim IsSent As Boolean
-        Dim gFromAddress As String = ""
-        Dim gAttachmentFile As String
+        Dim pFilePath As String
         Dim strBody As String
-        Dim gFrom As String = ""
-        gAttachmentFile = gSignedPath
+        Dim sToAddress As String = ""
+        pFilePath = gSignedPath
         strBody = gBody
         Dim strTemp As String
         If gSelectedRecs Is Nothing Then
@@ -81,21 +80,21 @@ Public Class FormProcess
                 Return
             End If
             Try
-                gAttachmentFile = dtSelected.Rows(i)("PDF_Filepath").ToString
-                If My.Computer.FileSystem.FileExists(gAttachmentFile) = False Then
+                pFilePath = dtSelected.Rows(i)("PDF_Filepath").ToString
+                If My.Computer.FileSystem.FileExists(pFilePath) = False Then
                     ' A missing PDF stops the whole run, not just this employee.
                     ' RunWorkerCompleted still fires afterwards.
-                    MsgBox("Unable to attach file." + "'" + gAttachmentFile + "'" + vbCrLf + " may be deleted/open." + vbCrLf + "System exiting sending test mail.", vbOKOnly + MsgBoxStyle.Critical)
+                    MsgBox("Unable to attach file." + "'" + pFilePath + "'" + vbCrLf + " may be deleted/open." + vbCrLf + "System exiting sending test mail.", vbOKOnly + MsgBoxStyle.Critical)
                     Exit Sub
                 End If
                 ' Extra attachments are joined with commas, for example "c:\a.pdf,c:\b.doc".
                 For Each strTemp In emailControl.ListBoxFileNames.Items
-                    gAttachmentFile = gAttachmentFile & "," & strTemp
+                    pFilePath = pFilePath & "," & strTemp
                 Next
                 strTemp = emailControl.Get_Dynamic_Files(dtSelected.Rows(i)("EmpCode").ToString, dtSelected.Rows(i)("PAN").ToString)
                 If strTemp <> "" Then
                     ' The dynamic-file result is appended as returned, with no comma added here.
-                    gAttachmentFile = gAttachmentFile & strTemp
+                    pFilePath = pFilePath & strTemp
                 End If
 
                 ' strBody holds the template and gBody is rebuilt from it for each employee, so
@@ -117,36 +116,36 @@ Public Class FormProcess
                 End If
 
                 If gIsRegister Then
-                    gFrom = dtSelected.Rows(i)("Email").ToString
+                    sToAddress = dtSelected.Rows(i)("Email").ToString
                 Else
-                    gFrom = gFromEmailAddress
+                    sToAddress = gFromEmailAddress
                 End If
                 If gIsMakeSysLive Then
-                    gFrom = dtSelected.Rows(i)("Email").ToString
+                    sToAddress = dtSelected.Rows(i)("Email").ToString
                 Else
-                    gFrom = gFromEmailAddress
+                    sToAddress = gFromEmailAddress
                 End If
 
                 ' SMTP takes precedence: Outlook is used only when the SMTP flag is off.
                 If gIsFromOutLook And gIsFromSmtp = False Then
 
-                    IsSent = sendMAPImail(gFromEmailAddress, gFromEmailName, gFrom,
+                    IsSent = sendMAPImail(gFromEmailAddress, gFromEmailName, sToAddress,
                                            dtSelected.Rows(i)("EmpName").ToString, gSubject,
-                                          gBody, gAttachmentFile, emailControl.txtCCAddress.Text)
+                                          gBody, pFilePath, emailControl.txtCCAddress.Text)
                 ElseIf gIsFromSmtp Then
 
                     If emailControl.CheckBoxSMPTPServerCredentials.Checked = False Then
 
-                        IsSent = sendSMTPMAil(gFromEmailAddress, gFromEmailName, gFrom,
+                        IsSent = sendSMTPMAil(gFromEmailAddress, gFromEmailName, sToAddress,
                                dtSelected.Rows(i)("EmpName").ToString, gSubject, gBody,
-                               gAttachmentFile, Trim(emailControl.TxtIP.Text), Trim(emailControl.TxtPort.Text),
+                               pFilePath, Trim(emailControl.TxtIP.Text), Trim(emailControl.TxtPort.Text),
                                emailControl.txtCCAddress.Text)
                     Else
                         ' This credentialed path takes its subject from TxtEmailSubject rather
                         ' than gSubject.
-                        IsSent = SendMailOneAttachment(gFromEmailAddress, gFromEmailName, gFrom,
+                        IsSent = SendMailOneAttachment(gFromEmailAddress, gFromEmailName, sToAddress,
                                dtSelected.Rows(i)("EmpName").ToString, emailControl.TxtEmailSubject.Text, gBody,
-                                gAttachmentFile, Trim(emailControl.TxtIP.Text), Trim(emailControl.TxtPort.Text),
+                                pFilePath, Trim(emailControl.TxtIP.Text), Trim(emailControl.TxtPort.Text),
                                 emailControl.txtCCAddress.Text)
                     End If
                 End If
@@ -156,13 +155,13 @@ Public Class FormProcess
                     gBody = Replace(Replace(emailControl.txtPwdBody.Text, "<Form Name>", gFormName), "<Password>", _
                                     dtSelected.Rows(i)("PAN").ToString)
                     If emailControl.rbMSOutlook.Checked Then
-                        IsSent = sendMAPImail(gFromEmailAddress, gFromEmailName, gFrom, dtSelected.Rows(i)("EmpName").ToString, emailControl.txtPwdSubject.Text, _
+                        IsSent = sendMAPImail(gFromEmailAddress, gFromEmailName, sToAddress, dtSelected.Rows(i)("EmpName").ToString, emailControl.txtPwdSubject.Text, _
                                              gBody, "", emailControl.txtCCAddress.Text) And IsSent
                     ElseIf emailControl.CheckBoxSMPTPServerCredentials.Checked = False Then
-                        IsSent = sendSMTPMAil(gFromEmailAddress, gFromEmailName, gFrom, dtSelected.Rows(i)("EmpName").ToString, emailControl.txtPwdSubject.Text, _
+                        IsSent = sendSMTPMAil(gFromEmailAddress, gFromEmailName, sToAddress, dtSelected.Rows(i)("EmpName").ToString, emailControl.txtPwdSubject.Text, _
                                              gBody, "", Trim(emailControl.TxtIP.Text), Trim(emailControl.TxtPort.Text), emailControl.txtCCAddress.Text) And IsSent
                     Else
-                        IsSent = SendMailOneAttachment(gFromEmailAddress, gFromEmailName, gFrom, dtSelected.Rows(i)("EmpName").ToString, emailControl.txtPwdSubject.Text, _
+                        IsSent = SendMailOneAttachment(gFromEmailAddress, gFromEmailName, sToAddress, dtSelected.Rows(i)("EmpName").ToString, emailControl.txtPwdSubject.Text, _
                                              gBody, "", Trim(emailControl.TxtIP.Text), Trim(emailControl.TxtPort.Text), emailControl.txtCCAddress.Text) And IsSent
                     End If
 
