@@ -108,7 +108,7 @@ Public Class FormProcess
                     End If
                 End If
 
-                gBody = Replace(Trim(strBody), "<Employee Name>", dtSelected.Rows(i)("EmpName").ToString)
+                gBody = Replace(Replace(Trim(strBody), "<Employee Name>", dtSelected.Rows(i)("EmpName").ToString), "<Deductee Name>", dtSelected.Rows(i)("EmpName").ToString)
                 ' The password inserted for "<Password>" is the employee's PAN.
                 If emailControl.rbSendWithInMail.Checked And emailControl.ChkSendPassword.Checked Then
                     gBody = gBody & _

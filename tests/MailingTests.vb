@@ -98,6 +98,8 @@ Public Class MailingTests
             StringAssert.Contains("Investment_E1.txt", messages(0).Data)
             StringAssert.Contains("E2[BBBPD2222B].pdf", messages(1).Data)
             StringAssert.DoesNotContain("Investment_E1.txt", messages(1).Data)
+            StringAssert.Contains("Dear Anil Mehta,", messages(0).Data)
+            StringAssert.Contains("Dear Bina Desai,", messages(1).Data)
         End Using
     End Sub
 
