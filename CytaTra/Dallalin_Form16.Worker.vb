@@ -257,8 +257,8 @@ Partial Public Class Dallalin_Form16
 
                     ' The signed and unsigned copies share one file name. Names are not made
                     ' unique, so two records that give the same name write to the same file.
-                    Ifile = gUnsignedPath + "\" + sOutputFileName
-                    Ofile = gSignedPath + "\" + sOutputFileName
+                    Ifile = gUnsignedPath + "/" + sOutputFileName
+                    Ofile = gSignedPath + "/" + sOutputFileName
 
                     gTotalTDSTotalTaxPaidOnPerquisite = gSelectedRecs.Rows(i).Item("TotalTDSTotalTaxPaidOnPerquisite").ToString
                     sEmpCode = gSelectedRecs.Rows(i).Item("EmpCode").ToString
@@ -565,8 +565,8 @@ getrecount:
                     If Directory.Exists(gSignedPath) = False Then
                         Directory.CreateDirectory(gSignedPath)
                     End If
-                    Ifile = gUnsignedPath + "\" + sOutputFileName
-                    Ofile = gSignedPath + "\" + sOutputFileName
+                    Ifile = gUnsignedPath + "/" + sOutputFileName
+                    Ofile = gSignedPath + "/" + sOutputFileName
 
                     arrOrgFiles(iSplitCounter) = Ifile
                     arrPans(iSplitCounter) = sEmpSerialNo

@@ -282,7 +282,8 @@ Namespace SBWinCertStorage
         Private Sub Reload()
             _certificates.Clear()
             For Each name In SystemStores
-                Dim store As New X509Store(name, StoreLocation.CurrentUser)
+                ' Windows names the personal store "MY" in any case; Mono keeps it as StoreName.My and tells names apart by case.
+                Dim store As New X509Store(If(String.Equals(name, "MY", StringComparison.OrdinalIgnoreCase), StoreName.My.ToString(), name), StoreLocation.CurrentUser)
                 store.Open(OpenFlags.ReadOnly)
                 For Each c In store.Certificates
                     _certificates.Add(New SBX509.TElX509Certificate With {.Certificate = c})

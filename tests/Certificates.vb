@@ -53,7 +53,7 @@ Public Module Certificates
         Return gen.Generate(New Asn1SignatureFactory("SHA256WITHRSA", keys.Private))
     End Function
 
-    ''' <summary>A new certificate with its private key in the current user's "MY" store while in use.</summary>
+    ''' <summary>A new certificate with its private key in the current user's personal store (Mono's StoreName.My, which certmgr fills) while in use.</summary>
     Public Class StoreCertificate
         Implements IDisposable
         Private ReadOnly _cert As Security.Cryptography.X509Certificates.X509Certificate2
@@ -67,7 +67,7 @@ Public Module Certificates
                 Dim p = CType(_cert.PrivateKey, Security.Cryptography.RSA).ExportParameters(True)
                 If {p.D, p.P, p.Q, p.DP, p.DQ, p.InverseQ}.All(Function(n) n(0) <> 0) Then Exit Do
             Loop
-            ' Mono's store keeps only the certificate (certs/MY/tbp-HASH.cer); reading it back, Mono takes
+            ' Mono's store keeps only the certificate (certs/My/tbp-HASH.cer); reading it back, Mono takes
             ' the private key from the key container named HASH: the upper-case hex digest, by the
             ' signature's hash algorithm, of the certificate's to-be-signed part. The key is put there first.
             Dim tbs = New X509CertificateParser().ReadCertificate(_cert.RawData).GetTbsCertificate()
@@ -75,14 +75,17 @@ Public Module Certificates
             _key = New Security.Cryptography.RSACryptoServiceProvider(New Security.Cryptography.CspParameters With {.KeyContainerName = hash})
             _key.ImportParameters(CType(_cert.PrivateKey, Security.Cryptography.RSA).ExportParameters(True))
             _key.PersistKeyInCsp = True
-            Using store As New Security.Cryptography.X509Certificates.X509Store("MY", Security.Cryptography.X509Certificates.StoreLocation.CurrentUser)
+            ' Under MONO_IOMAP an empty folder that the Windows name "MY" left beside My takes the file meant for My.
+            Dim windowsNamed = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), ".mono", "certs", "MY")
+            If Directory.Exists(windowsNamed) AndAlso Not Directory.EnumerateFileSystemEntries(windowsNamed).Any() Then Directory.Delete(windowsNamed)
+            Using store As New Security.Cryptography.X509Certificates.X509Store(Security.Cryptography.X509Certificates.StoreName.My, Security.Cryptography.X509Certificates.StoreLocation.CurrentUser)
                 store.Open(Security.Cryptography.X509Certificates.OpenFlags.ReadWrite)
                 store.Add(_cert)
             End Using
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose
-            Using store As New Security.Cryptography.X509Certificates.X509Store("MY", Security.Cryptography.X509Certificates.StoreLocation.CurrentUser)
+            Using store As New Security.Cryptography.X509Certificates.X509Store(Security.Cryptography.X509Certificates.StoreName.My, Security.Cryptography.X509Certificates.StoreLocation.CurrentUser)
                 store.Open(Security.Cryptography.X509Certificates.OpenFlags.ReadWrite)
                 store.Remove(_cert)
             End Using

@@ -61,11 +61,11 @@ Public Class SigningTests
     End Sub
 
     <Test>
-    Public Sub Form16IsSignedAndOpensOnlyWithTheChosenColumn()
+    Public Sub Form16IsSignedInTheDefaultFoldersAndOpensOnlyWithTheChosenColumn()
+        UseAFreshProgramFolder()
         Using signer As New StoreCertificate("Form16 Signer"), answers As New MessageBoxAnswerer
             Using window = OpenMainWindow()
                 Dim wizard = window.OpenForm16()
-                Dim folder = NewFolder()
                 wizard.CheckDSC.Checked = True
                 wizard.ButtonNext.PerformClick()
                 Dim row = wizard.DGCertList.Rows.Cast(Of DataGridViewRow)().First(Function(r) CStr(r.Cells(0).Value) = "Form16 Signer")
@@ -74,15 +74,13 @@ Public Class SigningTests
                 wizard.CheckBoxAddPassword.Checked = True
                 wizard.cmbPwd.Text = "Date of Birth"
                 wizard.ButtonNext.PerformClick()
-                wizard.tbSourceFolder.Text = Path.Combine(folder, "unsigned")
-                wizard.tbDestFolder.Text = Path.Combine(folder, "signed")
                 Do While wizard.ButtonNext.Text <> "Finish"
                     wizard.ButtonNext.PerformClick()
                 Loop
                 wizard.chkTurbo.Checked = False
                 wizard.ProcessGrid()
                 RunDoWork(wizard)
-                Dim file = Path.Combine(folder, "signed", "E2[BBBPD2222B].pdf")
+                Dim file = Path.Combine(wizard.tbDestFolder.Text, "E2[BBBPD2222B].pdf")
                 StringAssert.Contains("Signer Certificate Common Name: Form16 Signer", PdfSig(file, "02021985"), String.Join(" / ", answers.Texts))
                 Assert.Throws(Of IOException)(Sub() PdfText(file, "BBBPD2222B"))
                 StringAssert.Contains("Unregistered Version | Digitally Signed", PdfText(file, "02021985"))
